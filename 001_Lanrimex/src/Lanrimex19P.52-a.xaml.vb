@@ -1,0 +1,14 @@
+Imports System.Windows.Controls
+Imports C1.WPF
+Imports Microsoft.WindowsAPICodePack.Dialogs
+Imports System.Management
+
+Partial Public Class a
+    Inherits System.Windows.Window
+
+
+#Region "#Ph3 ボタン、コンボボックスコントロール 変更"
+
+#End Region
+
+End Class

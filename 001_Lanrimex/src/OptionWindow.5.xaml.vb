@@ -1,0 +1,4 @@
+Partial Public Class OptionWindow
+    Inherits System.Windows.Window
+
+End Class
