@@ -9,6 +9,7 @@ Module mdlSubject_E
 	Public MY_SERIAL_MASTER As String = "XXXX-XXXX-XXXX-XXXX"
 End Module
 
+Namespace My
 <Global.System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Editors.SettingsDesigner.SettingsSingleFileGenerator", "15.1.0.0"),
  Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)>
 Partial Friend NotInheritable Class MySettings
@@ -26,3 +27,4 @@ Partial Friend NotInheritable Class MySettings
 		End Get
 	End Property
 End Class
+End Namespace
