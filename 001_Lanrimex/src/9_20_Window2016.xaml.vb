@@ -5,7 +5,7 @@ Imports System.Reflection
 Imports System.Windows
 Imports System.Windows.Input
 
-Partial Public Class a
+Partial Public Class MainWindow
     Inherits System.Windows.Window
 
     '---ファイルを開く情報内容表示

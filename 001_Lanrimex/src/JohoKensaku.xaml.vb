@@ -5,27 +5,8 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
 
-Partial Public Class JohoKensaku
+Partial Public Class MainWindow
     Inherits System.Windows.Window
-
-    Private Const STR_TREENOT As String = "NOT("
-    Private Const STR_TREEORSEP As String = " + "
-
-    Private pv_tooltipItemHint As ToolTip
-
-    Friend WithEvents rdoKamoku_1 As System.Windows.Controls.RadioButton
-    Friend WithEvents rdoKamoku_2 As System.Windows.Controls.RadioButton
-    Friend WithEvents rdoKamoku_3 As System.Windows.Controls.RadioButton
-    Friend WithEvents rdoKamoku_4 As System.Windows.Controls.RadioButton
-    Friend WithEvents rdoKamoku_5 As System.Windows.Controls.RadioButton
-    Friend WithEvents rdoKamoku_6 As System.Windows.Controls.RadioButton
-    Friend WithEvents rdoKamoku_7 As System.Windows.Controls.RadioButton
-    Friend WithEvents lboxJKDaibunrui As System.Windows.Controls.ListBox
-    Friend WithEvents lboxJKCyubunrui As System.Windows.Controls.ListBox
-    Friend WithEvents lboxJKSyoubunrui As System.Windows.Controls.ListBox
-    Friend WithEvents chkJKMondaiNaiyouNot As System.Windows.Controls.CheckBox
-    Friend WithEvents lboxJKNewMondai As System.Windows.Controls.ListBox
-    Friend WithEvents fgResult As C1.WPF.FlexGrid.C1FlexGrid
 
     Private Sub lboxJKSyoubunrui_MouseUp(ByVal sender As Object, ByVal e As MouseButtonEventArgs) Handles lboxJKSyoubunrui.MouseUp
         Try

@@ -3,7 +3,7 @@ Imports C1.WPF
 Imports Microsoft.WindowsAPICodePack.Dialogs
 Imports System.Management
 
-Partial Public Class a
+Partial Public Class MainWindow
     Inherits System.Windows.Window
 
 

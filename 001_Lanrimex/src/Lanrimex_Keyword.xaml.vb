@@ -9,7 +9,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports LinqToXaml
 
-Partial Public Class a
+Partial Public Class MainWindow
     Inherits System.Windows.Window
 
     ''' <summary>

@@ -4,18 +4,8 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media
 
-Partial Public Class a
+Partial Public Class MainWindow
 	Inherits System.Windows.Window
-
-	Private Const STR_ALLRECORDS As String = "全レコード"
-	Private pv_sSTColumn() As String				'Search Tree のカラム内容
-	Private pv_nSTMouseDownCol As Integer			'MouseDownした時のカラムインデックス
-	Private pv_sNowJK As String						'ツリーノードの現在表示中のキー
-	Private pv_pointDropDownInitial As Point		'マウスを押した座標を予備
-	Private pv_TimerOfAreaHistorySplitter As System.Windows.Threading.DispatcherTimer
-
-	Friend WithEvents SearchTreeHeight As RowDefinition
-	Friend WithEvents fgSearchTree As C1.WPF.FlexGrid.C1FlexGrid
 
 #Region " SearchTree系、JK系,History系 "
 	Private Sub btnJKBack_Click(sender As Object, e As RoutedEventArgs) Handles btnJKBack.Click
@@ -394,7 +384,7 @@ Partial Public Class a
 		MenuESearchArea_PerformClick()
 	End Sub
 
-	Private Sub tvHistory_MouseDoubleClick(sender As Object, e As MouseButtonEventArgs)
+	Private Sub tvHistory_MouseDoubleClick(sender As Object, e As MouseButtonEventArgs) Handles tvHistory.MouseDoubleClick
 		Try
 			'CopyToWel以外はCopy反応になってしまうので
 			If sender Is Nothing Or e.OriginalSource Is Nothing Then Return

@@ -9,47 +9,6 @@ Imports C1.WPF.FlexGrid
 Partial Public Class MainWindow
     Inherits Window
 
-    Friend WithEvents MainWindow As MainWindow
-    Friend WithEvents MenuFOpenPDF As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuFOpenWord As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuFOpenIchitaro As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuFOpenText As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuFOpenLib As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuExit As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuEOpenSound As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuEEditPDF As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuEEditText As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuEEditDoc As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuESearchArea As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuEPreviewArea As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuEMaxMin As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuEResetColumnsResult As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuEResetColumnsWel As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuTMakeTest As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuTAddTest As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuTInstData As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuTHistoryInp As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuTHistoryExp As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuTResultExp As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuTWebUpdate As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuTRebuildDB As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuTChmod As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuTOption As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuHAtFirst As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuHTutorial As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuHPDFManual As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuHSupport As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuHSystemInfo As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuHUserRegist As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuHSoftwareRegist As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuHUserKey As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuHVersion As System.Windows.Controls.MenuItem
-    Friend WithEvents sbarWindowBottom As System.Windows.Controls.TextBlock
-    Friend WithEvents AreaSearchHeight As System.Windows.Controls.RowDefinition
-    Friend WithEvents btnClearJoken2 As System.Windows.Controls.Button
-    Friend WithEvents btnJKBack2 As System.Windows.Controls.Button
-    Friend WithEvents TabCtrKensakuJoken As System.Windows.Controls.TabControl
-
     ''' <summary>索引インデックスの検索日時を更新</summary>
     ''' <param name="sSakuin">更新する索引インデックス名称</param>
     Public Function UpdateSakuinDate(ByVal sSakuin As String) As String

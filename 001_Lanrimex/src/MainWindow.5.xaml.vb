@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Windows
 Imports System.Windows.Input
 
-Partial Public Class a
+Partial Public Class MainWindow
     Inherits System.Windows.Window
 
     ''' <summary>
@@ -11,13 +11,6 @@ Partial Public Class a
     ''' </summary>
     Private Const STR_DDRESULT As String = "fgResult"
     Private Const STR_DDHISTORY As String = "tvHistory"
-
-    Private pv_sHensyuExist As String
-    Private pv_sDragDropSource As String
-    Private pv_objDragDropData As Object
-    Private nDraggingColumnWel As Integer
-
-    Friend WithEvents MenuEResetColumnsWel As System.Windows.Controls.MenuItem
 
     'チェックされた問題をテストトレイに取り込み
     Private Sub CopyToWel()

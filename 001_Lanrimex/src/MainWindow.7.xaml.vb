@@ -9,21 +9,10 @@ Imports C1.WPF
 Imports C1.WPF.FlexGrid
 Imports LinqToXaml
 
-Partial Public Class a
+Partial Public Class MainWindow
 	Inherits System.Windows.Window
 
 #Region " 変数 "
-
-	Private Const STR_TREEFREEMONDAI As String = "問題文 ["  '修正2021.02.05
-	Private Const STR_TREESAKUIN As String = "索引 ["		'修正2021.02.05
-
-	Private pv_tooltipItemHint As ToolTip
-
-	Private pv_sKeyword() As String								'修正2021.03.18
-	Private pv_bHilightAgreementWord As Boolean					'修正2021.03.18
-	Private COLOR_KEYWORD() As System.Windows.Media.Brush
-
-	Friend WithEvents modeKihon As System.Windows.Controls.TabItem
 
 #End Region
 

@@ -30,8 +30,8 @@ Partial Public Class MainWindow
             Loop
             ' Curly double quotes are made plain, so phrase syntax typed with either kind is
             ' parsed the same way.
-            strKeyword = strKeyword.Replace("“", """")
-            strKeyword = strKeyword.Replace("”", """")
+            strKeyword = strKeyword.Replace(ChrW(&H201C), """")
+            strKeyword = strKeyword.Replace(ChrW(&H201D), """")
             ' The normalized text is written back into the box.
             cboFreeWord.Text = strKeyword
 

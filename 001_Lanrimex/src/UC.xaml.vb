@@ -8,7 +8,7 @@ Imports System.Windows.Input
 Imports C1.WPF.RichTextBox
 Imports C1.WPF.RichTextBox.Documents
 
-Partial Public Class a
+Partial Public Class MainWindow
     Inherits System.Windows.Window
 
     ''' <summary>
@@ -17,34 +17,6 @@ Partial Public Class a
     ''' </summary>
     Private Const TIPS_BTNLOCK = "書き込み可能にします"
     Private Const TIPS_BTNUNLOCK = "書き込み不可にします"
-
-    ''' <summary>
-    ''' Selects which grid the file buttons act on: 0 for fgResult, 1 for fgWel.
-    ''' </summary>
-    Private pv_nActiveGrid As Integer
-    ''' <summary>
-    ''' While True, focus loss of rtxtKaniHyouji is ignored so its text is not saved during
-    ''' closing.
-    ''' </summary>
-    Private pv_bClosingForm As Boolean
-
-    Friend WithEvents txtNittei As System.Windows.Controls.TextBox
-    Friend WithEvents txtGakubu As System.Windows.Controls.TextBox
-    Friend WithEvents txtNanido As System.Windows.Controls.TextBox
-    Friend WithEvents txtKaitoHousiki As System.Windows.Controls.TextBox
-    Friend WithEvents txtBunrui1 As System.Windows.Controls.TextBox
-    Friend WithEvents txtBunrui2 As System.Windows.Controls.TextBox
-    Friend WithEvents txtBunrui3 As System.Windows.Controls.TextBox
-    Friend WithEvents txtBunrui4 As System.Windows.Controls.TextBox
-    Friend WithEvents txtBunrui5 As System.Windows.Controls.TextBox
-    Friend WithEvents txtBunrui6 As System.Windows.Controls.TextBox
-    Friend WithEvents txtBunrui7 As System.Windows.Controls.TextBox
-    Friend WithEvents txtBunrui8 As System.Windows.Controls.TextBox
-    Friend WithEvents txtSourceText As System.Windows.Controls.TextBox
-    Friend WithEvents txtBikou As System.Windows.Controls.TextBox
-    Friend WithEvents btnLockBikou As System.Windows.Controls.Button
-    Friend WithEvents btnLockMemo As System.Windows.Controls.Button
-    Friend WithEvents txtMemo As System.Windows.Controls.TextBox
 
     Private Sub btnDispPDF_Click(sender As Object, e As RoutedEventArgs) Handles btnDispPDF.Click
 
@@ -300,7 +272,7 @@ Partial Public Class a
 
     End Sub
 
-    Private Sub rtxtKaniHyouji_MouseDoubleClick(sender As Object, e As MouseButtonEventArgs)
+    Private Sub rtxtKaniHyouji_MouseDoubleClick(sender As Object, e As MouseButtonEventArgs) Handles rtxtKaniHyouji.MouseDoubleClick
 
         '   サイズ設定
         MenuEMaxMin_PerformClick()

@@ -5,11 +5,8 @@ Imports System.Windows
 Imports System.Windows.Input
 Imports C1.WPF
 
-Partial Public Class Welcome
+Partial Public Class MainWindow
     Inherits System.Windows.Window
-
-    Friend WithEvents tvHistory As C1.WPF.C1TreeView
-    Friend WithEvents fgWel As C1.WPF.FlexGrid.C1FlexGrid
 
 #Region "進捗ページ（履歴）"
     ''' <summary>

@@ -6,26 +6,8 @@ Imports C1.WPF
 Imports Microsoft.WindowsAPICodePack.Dialogs
 Imports Lanrimex.Ole.Edit
 
-Partial Public Class WinHistory
+Partial Public Class MainWindow
     Inherits System.Windows.Window
-
-    Private Const STR_DDHISTORY As String = "tvHistory"
-    Private Const HEADER_HISTORY As String = "ﾃｽﾄｷｰ,ﾃｽﾄID,作成日時,FileNo,年度,大学,日程・方式,学部・学科,問,検索条件,メモ,DaimonNo,校種,県,共通問題情報,問題作成時名称"
-
-    Private pv_pointDropDownInitial As Point       '左クリック押下時の座標
-    Private pv_sDragDropSource As String        'ドラッグ＆ドロップの開始場所保持
-    Private pv_objDragDropData As Object        'ドラッグ＆ドロップのデータ
-    Private pv_sBeforeEditNode As String        '編集開始ノード
-
-    Friend WithEvents tvHistory As C1.WPF.C1TreeView
-
-    Friend WithEvents ContextMenuHistory_IntoWel As System.Windows.Controls.MenuItem
-
-    Friend WithEvents ContextMenuHistory_Delete As System.Windows.Controls.MenuItem
-
-    Friend WithEvents ContextMenuHistory_Rename As System.Windows.Controls.MenuItem
-
-    Friend WithEvents TextBox As C1.WPF.C1DockPanel
 
     '■■■ドラッグアンドドロップ関係の処理■■■
 

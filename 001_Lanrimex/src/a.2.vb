@@ -11,16 +11,8 @@ Imports C1.WPF.FlexGrid
 
 Imports Microsoft.Win32
 
-Partial Public Class a
+Partial Public Class MainWindow
     Inherits System.Windows.Window
-
-    Friend WithEvents MenuEResetColumnsResult As System.Windows.Controls.MenuItem
-
-    Friend WithEvents MenuTHistoryInp As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuTHistoryExp As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuTResultExp As System.Windows.Controls.MenuItem
-
-    Friend WithEvents fgResult As C1.WPF.FlexGrid.C1FlexGrid
 
     '-------------------------------------------------------------------------------
     '　機能：検索結果の表示項目を既定に戻す

@@ -10,14 +10,33 @@ Imports System.Windows.Controls.Primitives
 Imports System.ComponentModel
 Imports C1.WPF
 
-Partial Public Class a
+Partial Public Class MainWindow
     Inherits System.Windows.Window
 
 #Region "P操作するメソッドエリア--------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------------"
 #Region "M_ContextMenu：タスクトレイ"
 
     Private Sub ContextMenuWel_TrayOut_Click(sender As Object, e As RoutedEventArgs) Handles ContextMenuWel_TrayOut.Click
-
+        Try
+            PlaySoundFile("Type.wav")
+            With fgWel
+                ' The selected rows leave the tray. As when a problem is added, the edit is made
+                ' on a copy of the table, found by 問題コード, and the grid is then rebound to it.
+                If 0 < .SelectedItems.Count Then
+                    Dim aDataTable As DataTable = CType(.ItemsSource, DataView).Table.Copy
+                    For Each aRowV As DataRowView In .SelectedItems
+                        For Each aRowT As DataRow In aDataTable.Select("問題コード = '" & aRowV("問題コード").ToString.Replace("'", "''") & "'")
+                            aDataTable.Rows.Remove(aRowT)
+                        Next
+                    Next
+                    .ItemsSource = aDataTable.AsDataView
+                    InitializeWelGrid(LanrimexUserSettings.Instance.columnsOrderWel)
+                    EnableWelGrid()
+                End If
+            End With
+        Catch ex As Exception
+            MessageBox.Show(System.Reflection.MethodBase.GetCurrentMethod.Name & "#" & Err.Number & vbCrLf & Err.Description, "エラー", MessageBoxButton.OK, MessageBoxImage.Error)
+        End Try
     End Sub
 
     Private Sub ContextMenuWel_PDF_Click(sender As Object, e As RoutedEventArgs) Handles ContextMenuWel_PDF.Click

@@ -6,20 +6,10 @@ Imports System.Windows.Media
 Imports System.Windows.Threading
 Imports C1.WPF.FlexGrid
 
-Partial Public Class a
+Partial Public Class MainWindow
     Inherits System.Windows.Window
 
 #Region "共通宣言部"
-
-    ''' <summary>
-    ''' Font sizes for the preview, picked by the three size buttons.
-    ''' </summary>
-    Private pv_dTextSizeS As Double
-    Private pv_dTextSizeM As Double
-    Private pv_dTextSizeL As Double
-
-    'Splitterタイマー（解説プレビュー）
-    Private pv_TimerOfAreaPrevSplitter As System.Windows.Threading.DispatcherTimer
 
 #End Region
 

@@ -4,7 +4,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
 
-Partial Public Class a
+Partial Public Class MainWindow
     Inherits System.Windows.Window
 
     ''' <summary>

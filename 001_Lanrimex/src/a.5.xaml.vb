@@ -5,19 +5,10 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports C1.WPF.FlexGrid
 
-Partial Public Class a
+Partial Public Class MainWindow
     Inherits System.Windows.Window
 
 #Region " 変数 "
-
-    Private pv_sJKOptionKEYWORD1 As String  ' JKオプション検索キーワード1
-    Private pv_sJKOptionKEYWORD2 As String  ' JKオプション検索キーワード2
-    Private pv_sJKOptionKEYWORD3 As String  ' JKオプション検索キーワード3
-    ''' <summary>
-    ''' This slot holds the exclusion keyword, sNOT from the option dialog, not a fourth search
-    ''' word.
-    ''' </summary>
-    Private pv_sJKOptionKEYWORD4 As String  ' JKオプション検索キーワード4
 
     ''' <summary>
     ''' This array runs parallel to the rows of lboxJKDaigaku50, index for index. It is filled in
@@ -25,11 +16,6 @@ Partial Public Class a
     ''' </summary>
     Private sJKDaigaku50ListUnivCode() As String ' JK大学50音順リストから選択されたアイテムの大学コード
     Private sJKDaigaku50ListMoji As String       ' JK大学50音順リスト検索変数
-
-    Friend WithEvents lboxJKDaigaku50 As System.Windows.Controls.ListBox
-    Friend WithEvents cboJKKanaGyou As System.Windows.Controls.ComboBox
-    Friend WithEvents cboJKKana As System.Windows.Controls.ComboBox
-    Friend WithEvents cboFreeWord As System.Windows.Controls.ComboBox
 
 #End Region
 

@@ -7,13 +7,8 @@ Imports System.Data.OleDb
 Imports System.Data.Common
 Imports Microsoft.WindowsAPICodePack.Dialogs
 
-Partial Public Class a
+Partial Public Class MainWindow
     Inherits System.Windows.Window
-
-    Friend WithEvents rdoHidukeJun As System.Windows.Controls.RadioButton
-    Friend WithEvents lboxJKSakuin As System.Windows.Controls.ListBox
-
-    Private nSakuinBold As Integer
 
     Private sJKSakuinListSearchName1() As String
     Private sJKSakuinListSearchName2() As String

@@ -5,7 +5,7 @@ Imports System.Windows.Input
 Imports C1.WPF
 Imports C1.WPF.FlexGrid
 Imports LinqToXaml
-Partial Public Class a
+Partial Public Class MainWindow
     Inherits System.Windows.Window
 
     ''' <summary>

@@ -10,16 +10,8 @@ Imports System.Data.OleDb
 Imports System.Runtime.InteropServices
 Imports System.Diagnostics
 
-Partial Public Class a
+Partial Public Class MainWindow
     Inherits System.Windows.Window
-
-    Friend WithEvents MainWindow As Lanrimex.a
-    Friend WithEvents MenuESearchArea As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuEPreviewArea As System.Windows.Controls.MenuItem
-    Friend WithEvents MenuEMaxMin As System.Windows.Controls.MenuItem
-    Friend WithEvents AreaSearchHeight As System.Windows.Controls.RowDefinition
-    Friend WithEvents btnAreaHistorySplitter As System.Windows.Controls.Button
-    Friend WithEvents AreaPrevWidth As System.Windows.Controls.ColumnDefinition
 
     Private Sub MenuHSupport_Click(sender As Object, e As RoutedEventArgs) Handles MenuHSupport.Click
         Try

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Reflection
 Imports System.Windows
 
-Partial Public Class frmLanrimex
+Partial Public Class MainWindow
     Inherits Window
 
 #Region "wpファイルを開く"

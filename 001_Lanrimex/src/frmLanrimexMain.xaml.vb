@@ -4,23 +4,8 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports C1.WPF.FlexGrid
 
-Partial Public Class frmLanrimexMain
+Partial Public Class MainWindow
     Inherits System.Windows.Window
-
-    ''' <summary>
-    ''' Tags drags that start in fgResult, and is stored in pv_sDragDropSource when a drag begins.
-    ''' </summary>
-    Const STR_DDRESULT As String = "fgResult"
-    Private pv_sHensyuExist As String
-    Private pv_pointDropDownInitial As Point
-    Private pv_sDragDropSource As String
-    Private pv_objDragDropData As Object
-    Private nDraggingColumnResult As Integer
-
-    Friend WithEvents MenuEResetColumnsResult As MenuItem
-    Friend WithEvents fgResult As C1FlexGrid
-    Friend WithEvents txtRecCount As TextBox
-    Friend WithEvents fgWel As C1FlexGrid
 
     ''' <summary>
     ''' Fills the rest of typHistory from two queries keyed on sDaimonNo, and on sSetName and

@@ -5,7 +5,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media
 
-Partial Public Class frmMain
+Partial Public Class MainWindow
     Inherits Window
 
     ''' <summary>
@@ -24,16 +24,6 @@ Partial Public Class frmMain
     Private nJKNewBunruiListLevel() As Integer              ' 分類リストのレベル
     Private nJKNewBunruiListCode() As Integer               ' 分類リストの分類コード
     Private nJKNewBunruiListName() As String                ' 分類リストの分類名
-
-    Friend WithEvents lboxJKNewMondai As ListBox
-    Friend WithEvents chkJKNewMondaiNaiyouNot As CheckBox
-    Friend WithEvents lboxJKNanido As ListBox
-    Friend WithEvents chkJKNanidoNot As CheckBox
-    Friend WithEvents lboxJKKaitou As ListBox
-    Friend WithEvents chkJKKaitouNot As CheckBox
-    Friend WithEvents cboJKKeitou As ComboBox
-    Friend WithEvents cboJKBunya As ComboBox
-    Friend WithEvents fgResult As C1.WPF.FlexGrid.C1FlexGrid
 
     ' 【設問内容】ボタンクリック
     Private Sub btnJKNewMondaiNaiyo_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles btnJKNewMondaiNaiyo.Click

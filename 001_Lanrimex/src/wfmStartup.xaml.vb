@@ -2,10 +2,10 @@ Imports System.ComponentModel
 Imports System.Windows
 Imports System.Windows.Controls
 Class StartUpWindow
-    Private fm As wfmStartup = Nothing
+    Private fm As MainWindow = Nothing
 
     Private Sub StartUpWindow_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
-        fm = New wfmStartup()
+        fm = New MainWindow()
         Try
             ' Pump messages so this window keeps responding until fm reports loaded or an auto web
             ' update starts; any exception just ends the wait.
