@@ -52,7 +52,7 @@ Partial Public Class MainWindow
 				End With
 				Exit Sub
 			Else
-				If Chr(&H22) = Left(value, 1) And Chr(&H22) = Right(value, 1) Then
+				If Chr(&H22) = Strings.Left(value, 1) And Chr(&H22) = Right(value, 1) Then
 					' The parsing only checks the first and last characters for quotes. Every
 					' branch below keeps the quotes on each phrase, and KaniHyouji_ShowKeyword
 					' strips them later. For example, "ab" OR "cd" fills slot 0 with "ab" and slot
@@ -145,7 +145,7 @@ Partial Public Class MainWindow
 			' Phrase mode is decided by the first slot alone; a lone quote character is too short
 			' to count.
 			If 1 < pv_sKeyword(LBound(pv_sKeyword)).Length Then
-				If Chr(&H22) = Left(pv_sKeyword(LBound(pv_sKeyword)), 1) And Chr(&H22) = Right(pv_sKeyword(LBound(pv_sKeyword)), 1) Then
+				If Chr(&H22) = Strings.Left(pv_sKeyword(LBound(pv_sKeyword)), 1) And Chr(&H22) = Right(pv_sKeyword(LBound(pv_sKeyword)), 1) Then
 					bPhrase = True
 					For i As Integer = LBound(pv_sKeyword) To UBound(pv_sKeyword)
 						If pv_sKeyword(i) <> "" Then
@@ -323,7 +323,7 @@ Partial Public Class MainWindow
 				' least one character. If it does not, the current highlighting is left unchanged.
 				If ">".Length + STR_TREEFREEMONDAI.Length + "]".Length < sColumn.Length Or 		'修正2021.02.05
 				   ">".Length + STR_TREESAKUIN.Length + "]".Length < sColumn.Length Then		'修正2021.02.05
-					If Left(sColumn, ">".Length + STR_TREEFREEMONDAI.Length) = ">" & STR_TREEFREEMONDAI And							'修正2021.02.05
+					If Strings.Left(sColumn, ">".Length + STR_TREEFREEMONDAI.Length) = ">" & STR_TREEFREEMONDAI And							'修正2021.02.05
 					   Right(sColumn, "]".Length) = "]" Then																				'修正2021.02.05
 						' For ">問題文 [abc]", the prefix and marks total 7 characters, so Mid starts
 						' at 7 and takes 10 − 7 = 3 characters, giving "abc".
@@ -345,7 +345,7 @@ Partial Public Class MainWindow
 						End If
 						KaniHyouji_SetKeyword(s)
 						KaniHyouji_ShowKeyword()														'修正2021.03.14
-					ElseIf Left(sColumn, ">".Length + STR_TREESAKUIN.Length) = ">" & STR_TREESAKUIN And						'修正2021.02.05
+					ElseIf Strings.Left(sColumn, ">".Length + STR_TREESAKUIN.Length) = ">" & STR_TREESAKUIN And						'修正2021.02.05
 						   Right(sColumn, "]".Length) = "]" Then																'修正2021.02.05
 						Dim s As String = Mid(sColumn, ">".Length + STR_TREESAKUIN.Length + 1, sColumn.Length - (">".Length + STR_TREESAKUIN.Length + "]".Length))			'修正2021.02.05
 						KaniHyouji_SetKeyword(s)
