@@ -18,6 +18,7 @@ namespace LanrimexCopyTool
 
         public const int SearchYearBegin = 0;
         public const int SearchYearEnd = 18;
+        public const int iNendoMax = 2018;
 
         public static string[] CommandLineArgs { get; private set; }
 
