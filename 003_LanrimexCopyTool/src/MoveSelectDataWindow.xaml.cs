@@ -255,78 +255,78 @@ namespace LanrimexCopyTool
                 App.sKamoku = "生物";
                 App.sKamokuCd = "B";
                 App.sKamokuCdName = "Biology";
-                // Characters 3 to 6 of the entry are the year, e.g. "Lanrimex2020  化学" gives "2020".
-                App.sNendo = lstStoredData.SelectedItem.ToString().Substring(3, 4);
+                // Characters 8 to 11 of the entry are the year, e.g. "Lanrimex2020  化学" gives "2020".
+                App.sNendo = lstStoredData.SelectedItem.ToString().Substring(8, 4);
             }
             else if (-1 < lstStoredData.SelectedItem.ToString().IndexOf("化学"))
             {
                 App.sKamoku = "化学";
                 App.sKamokuCd = "C";
                 App.sKamokuCdName = "Chemistry";
-                App.sNendo = lstStoredData.SelectedItem.ToString().Substring(3, 4);
+                App.sNendo = lstStoredData.SelectedItem.ToString().Substring(8, 4);
             }
             else if (-1 < lstStoredData.SelectedItem.ToString().IndexOf("英語"))
             {
                 App.sKamoku = "英語";
                 App.sKamokuCd = "E";
                 App.sKamokuCdName = "English";
-                App.sNendo = lstStoredData.SelectedItem.ToString().Substring(3, 4);
+                App.sNendo = lstStoredData.SelectedItem.ToString().Substring(8, 4);
             }
             else if (-1 < lstStoredData.SelectedItem.ToString().IndexOf("地理"))
             {
                 App.sKamoku = "地理";
                 App.sKamokuCd = "G";
                 App.sKamokuCdName = "Geography";
-                App.sNendo = lstStoredData.SelectedItem.ToString().Substring(3, 4);
+                App.sNendo = lstStoredData.SelectedItem.ToString().Substring(8, 4);
             }
             else if (-1 < lstStoredData.SelectedItem.ToString().IndexOf("日本史"))
             {
                 App.sKamoku = "日本史";
                 App.sKamokuCd = "H";
                 App.sKamokuCdName = "History";
-                App.sNendo = lstStoredData.SelectedItem.ToString().Substring(3, 4);
+                App.sNendo = lstStoredData.SelectedItem.ToString().Substring(8, 4);
             }
             else if (-1 < lstStoredData.SelectedItem.ToString().IndexOf("国語"))
             {
                 App.sKamoku = "国語";
                 App.sKamokuCd = "J";
                 App.sKamokuCdName = "Japanese";
-                App.sNendo = lstStoredData.SelectedItem.ToString().Substring(3, 4);
+                App.sNendo = lstStoredData.SelectedItem.ToString().Substring(8, 4);
             }
             else if (-1 < lstStoredData.SelectedItem.ToString().IndexOf("数学"))
             {
                 App.sKamoku = "数学";
                 App.sKamokuCd = "M";
                 App.sKamokuCdName = "Mathematics";
-                App.sNendo = lstStoredData.SelectedItem.ToString().Substring(3, 4);
+                App.sNendo = lstStoredData.SelectedItem.ToString().Substring(8, 4);
             }
             else if (-1 < lstStoredData.SelectedItem.ToString().IndexOf("物理"))
             {
                 App.sKamoku = "物理";
                 App.sKamokuCd = "P";
                 App.sKamokuCdName = "Physics";
-                App.sNendo = lstStoredData.SelectedItem.ToString().Substring(3, 4);
+                App.sNendo = lstStoredData.SelectedItem.ToString().Substring(8, 4);
             }
             else if (-1 < lstStoredData.SelectedItem.ToString().IndexOf("公民"))
             {
                 App.sKamoku = "公民";
                 App.sKamokuCd = "V";
                 App.sKamokuCdName = "ciVics";
-                App.sNendo = lstStoredData.SelectedItem.ToString().Substring(3, 4);
+                App.sNendo = lstStoredData.SelectedItem.ToString().Substring(8, 4);
             }
             else if (-1 < lstStoredData.SelectedItem.ToString().IndexOf("世界史"))
             {
                 App.sKamoku = "世界史";
                 App.sKamokuCd = "W";
                 App.sKamokuCdName = "WorldHistory";
-                App.sNendo = lstStoredData.SelectedItem.ToString().Substring(3, 4);
+                App.sNendo = lstStoredData.SelectedItem.ToString().Substring(8, 4);
             }
             else if (-1 < lstStoredData.SelectedItem.ToString().IndexOf("地学・総合"))
             {
                 App.sKamoku = "地学・総合";
                 App.sKamokuCd = "T";
                 App.sKamokuCdName = "Earth";
-                App.sNendo = lstStoredData.SelectedItem.ToString().Substring(3, 4);
+                App.sNendo = lstStoredData.SelectedItem.ToString().Substring(8, 4);
             }
             else
             {

@@ -108,8 +108,8 @@ namespace LanrimexCopyTool
                     if (info.DriveType == System.IO.DriveType.CDRom && info.IsReady)
                     {
                         // The label is upper-cased, trimmed and padded to at least 8 characters so
-                        // that the fixed-position Substring calls below cannot go past the end for
-                        // short labels. For example "lanrimex09b_s" becomes "LANRIMEX09B_S".
+                        // that the 8-letter prefix check below cannot go past the end for short
+                        // labels. For example "lanrimex09b_s" becomes "LANRIMEX09B_S".
                         string sVolume = info.VolumeLabel.ToUpper().Trim().PadRight(8);
                         Console.WriteLine(sVolume);
 
@@ -167,18 +167,18 @@ namespace LanrimexCopyTool
 
                         // Years 06 to 18 with "_200" after the subject letter form the newer
                         // layout (nCDVer 2). For example LANRIMEX12E_200 gives year 2012 and subject
-                        // English. Character 7 is '2' here, so the English sub-switch always takes
+                        // English. Character 12 is '2' here, so the English sub-switch always takes
                         // its default branch. A non-numeric year position makes int.Parse throw.
-                        if (sVolume.Substring(0, 3).Equals("LANRIMEX") && int.Parse(sVolume.Substring(3, 2)) >= 6 && int.Parse(sVolume.Substring(3, 2)) <= 18 && sVolume.Substring(6).Equals("_200"))
+                        if (sVolume.Substring(0, 8).Equals("LANRIMEX") && int.Parse(sVolume.Substring(8, 2)) >= 6 && int.Parse(sVolume.Substring(8, 2)) <= 18 && sVolume.Substring(11).Equals("_200"))
                         {
                             // An unlisted subject letter falls through without returning, and the
                             // drive is then treated as an unrecognised disc.
-                            if ("BCEGHJMPVWT".IndexOf(sVolume.Substring(5, 1)) > -1)
+                            if ("BCEGHJMPVWT".IndexOf(sVolume.Substring(10, 1)) > -1)
                             {
                                 App.sCDVolume = sVolume;
                                 App.sDrive = info.Name.Substring(0, 1);
-                                App.sNendo = "20" + sVolume.Substring(3, 2);
-                                switch (sVolume.Substring(5, 1))
+                                App.sNendo = "20" + sVolume.Substring(8, 2);
+                                switch (sVolume.Substring(10, 1))
                                 {
                                     case "B":
                                         App.sKamokuCd = "B";
@@ -193,7 +193,7 @@ namespace LanrimexCopyTool
                                         App.sKamokuCdName = "Chemistry";
                                         break;
                                     case "E":
-                                        switch (sVolume.Substring(7, 1))
+                                        switch (sVolume.Substring(12, 1))
                                         {
                                             case "E":
                                                 App.sKamokuCd = "E";
@@ -280,18 +280,18 @@ namespace LanrimexCopyTool
                                 return true;
                             }
                         }
-                        else if (sVolume.Substring(0, 3).Equals("LANRIMEX") && int.Parse(sVolume.Substring(3, 2)) >= 6 && int.Parse(sVolume.Substring(3, 2)) <= 18 && sVolume.Substring(6, 1).Equals("_") &&
-                        (((!sVolume.Substring(5, 1).Equals("E") && sVolume.Substring(7, 1).Equals("S"))) ||
-                        (sVolume.Substring(5, 1).Equals("E") && ((("EWS".IndexOf(sVolume.Substring(7, 1)) > -1) && (11 <= int.Parse(sVolume.Substring(3, 2)) && int.Parse(sVolume.Substring(3, 2)) <= 18)) ||
-                        (("EW".IndexOf(sVolume.Substring(7, 1)) > -1) && (7 <= int.Parse(sVolume.Substring(3, 2)) && int.Parse(sVolume.Substring(3, 2)) <= 10)) ||
-                        (("S".IndexOf(sVolume.Substring(7, 1)) > -1) && (6 == int.Parse(sVolume.Substring(3, 2))))))))
+                        else if (sVolume.Substring(0, 8).Equals("LANRIMEX") && int.Parse(sVolume.Substring(8, 2)) >= 6 && int.Parse(sVolume.Substring(8, 2)) <= 18 && sVolume.Substring(11, 1).Equals("_") &&
+                        (((!sVolume.Substring(10, 1).Equals("E") && sVolume.Substring(12, 1).Equals("S"))) ||
+                        (sVolume.Substring(10, 1).Equals("E") && ((("EWS".IndexOf(sVolume.Substring(12, 1)) > -1) && (11 <= int.Parse(sVolume.Substring(8, 2)) && int.Parse(sVolume.Substring(8, 2)) <= 18)) ||
+                        (("EW".IndexOf(sVolume.Substring(12, 1)) > -1) && (7 <= int.Parse(sVolume.Substring(8, 2)) && int.Parse(sVolume.Substring(8, 2)) <= 10)) ||
+                        (("S".IndexOf(sVolume.Substring(12, 1)) > -1) && (6 == int.Parse(sVolume.Substring(8, 2))))))))
                         {
-                            if ("BCEGHJMPVWT".IndexOf(sVolume.Substring(5, 1)) > -1)
+                            if ("BCEGHJMPVWT".IndexOf(sVolume.Substring(10, 1)) > -1)
                             {
                                 App.sCDVolume = sVolume;
                                 App.sDrive = info.Name.Substring(0, 1);
-                                App.sNendo = "20" + sVolume.Substring(3, 2);
-                                switch (sVolume.Substring(5, 1))
+                                App.sNendo = "20" + sVolume.Substring(8, 2);
+                                switch (sVolume.Substring(10, 1))
                                 {
                                     case "B":
                                         App.sKamokuCd = "B";
@@ -306,7 +306,7 @@ namespace LanrimexCopyTool
                                         App.sKamokuCdName = "Chemistry";
                                         break;
                                     case "E":
-                                        switch (sVolume.Substring(7, 1))
+                                        switch (sVolume.Substring(12, 1))
                                         {
                                             case "E":
                                                 App.sKamokuCd = "E";
@@ -396,11 +396,11 @@ namespace LanrimexCopyTool
                             App.nCDVer = 1;
                             return true;
                         }
-                        else if (sVolume.Substring(0, 3).Equals("LANRIMEX") && int.Parse(sVolume.Substring(3, 2)) <= 5 && sVolume.Substring(5, 2).Equals("V2"))
+                        else if (sVolume.Substring(0, 8).Equals("LANRIMEX") && int.Parse(sVolume.Substring(8, 2)) <= 5 && sVolume.Substring(10, 2).Equals("V2"))
                         {
                             App.sCDVolume = sVolume;
                             App.sDrive = info.Name.Substring(0, 1);
-                            App.sNendo = "200" + sVolume.Substring(4, 1);
+                            App.sNendo = "200" + sVolume.Substring(9, 1);
                             App.sKamokuCd = "";
                             App.sKamokuCdSub = "";
                             App.sKamoku = "";
@@ -408,12 +408,12 @@ namespace LanrimexCopyTool
                             App.nCDVer = 2;
                             return true;
                         }
-                        else if (sVolume.Substring(0, 3).Equals("LANRIMEX") && int.Parse(sVolume.Substring(3, 2)) <= 5 && (sVolume.Substring(6, 2).Equals("_S") && (("BCEGHJMPVW".IndexOf(sVolume.Substring(5, 1))) > -1)))
+                        else if (sVolume.Substring(0, 8).Equals("LANRIMEX") && int.Parse(sVolume.Substring(8, 2)) <= 5 && (sVolume.Substring(11, 2).Equals("_S") && (("BCEGHJMPVW".IndexOf(sVolume.Substring(10, 1))) > -1)))
                         {
                             App.sCDVolume = sVolume;
                             App.sDrive = info.Name.Substring(0, 1);
-                            App.sNendo = "200" + sVolume.Substring(4, 1);
-                            switch (sVolume.Substring(5, 1))
+                            App.sNendo = "200" + sVolume.Substring(9, 1);
+                            switch (sVolume.Substring(10, 1))
                             {
                                 case "B":
                                     App.sKamokuCd = "B";
