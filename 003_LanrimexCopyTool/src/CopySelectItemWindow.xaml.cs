@@ -87,6 +87,7 @@ namespace LanrimexCopyTool
             App.bTXT = (bool)chkTXT.IsChecked;
             App.bTXT0 = (bool)chkTXT0.IsChecked;
             App.bTIF = (bool)chkTIF.IsChecked;
+            App.bVOICE = (bool)chkVOICE.IsChecked;
 
             // At least one of these formats must be chosen before the dialog may close with OK.
             if (!App.bWord && !App.bIchitaro && !App.bPDF && !App.bTXT && !App.bTXT0 && !App.bTIF)

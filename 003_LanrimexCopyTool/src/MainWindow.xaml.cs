@@ -1277,7 +1277,7 @@ namespace LanrimexCopyTool
 		/// LPWStr fields.
 		/// </summary>
 		[DllImport("shell32.dll", CharSet = CharSet.Unicode)]
-		private static extern int SHFileOperation([In] ref SHFILEOPSTRUCT lpFileOp);
+		private static extern int SHFileOperation(ref SHFILEOPSTRUCT lpFileOp);
 
 		/// <summary>
 		/// This matches the native FILEOP_FLAGS, which is 16 bits wide, so the struct layout lines
