@@ -391,10 +391,10 @@ Partial Public Class MainWindow
 
 			'更新		**************************************************
 			'　ローカルのデータベースを更新
-			Using DB As New Data.OleDb.OleDbConnection
+			Using DB As New System.Data.OleDb.OleDbConnection
 				DB.ConnectionString = CreateDBConnStr()
 				DB.Open()
-				Using cmd As New Data.OleDb.OleDbCommand(sSQL, DB)
+				Using cmd As New System.Data.OleDb.OleDbCommand(sSQL, DB)
 					' Blank text is stored as a single space rather than an empty string.
 					cmd.Parameters.AddWithValue("@ExamText", IIf(sExamText <> "", sExamText, " "))
 					cmd.Parameters.AddWithValue("@DaimonNo", If(sDaimonNo, ""))
@@ -404,10 +404,10 @@ Partial Public Class MainWindow
 			End Using
 
 			'　共有のデータベースを更新
-			Using DB As New Data.OleDb.OleDbConnection
+			Using DB As New System.Data.OleDb.OleDbConnection
 				DB.ConnectionString = CreateMasterDBConnStr()
 				DB.Open()
-				Using cmd As New Data.OleDb.OleDbCommand(sSQL, DB)
+				Using cmd As New System.Data.OleDb.OleDbCommand(sSQL, DB)
 					cmd.Parameters.AddWithValue("@ExamText", IIf(sExamText <> "", sExamText, " "))
 					cmd.Parameters.AddWithValue("@DaimonNo", If(sDaimonNo, ""))
 					cmd.ExecuteNonQuery()
