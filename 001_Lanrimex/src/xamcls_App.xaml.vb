@@ -12,10 +12,10 @@ Public Class clsBoot
     <STAThread()> _
     Public Shared Sub main()
         'db再構築との競合を防止
-        Dim mtx As Threading.Mutex
+        Dim mtx As System.Threading.Mutex
         Try
             ' The name must match the one the rebuild tool creates, or the check never sees it.
-            mtx = New Threading.Mutex(False, "Global\Lanrimex2019RebuildDB2.exe")
+            mtx = New System.Threading.Mutex(False, "Global\Lanrimex2019RebuildDB2.exe")
         Catch ex As ApplicationException
             MessageBox.Show("データベース再構築プログラムの起動中はデータベース再構築を行うことができません。", "エラー", MessageBoxButton.OK, MessageBoxImage.Error)
             Return
@@ -33,7 +33,7 @@ Public Class clsBoot
 
         'Webアップデートとの競合を防止
         Try
-            mtx = New Threading.Mutex(False, "Global\WebUpdate")
+            mtx = New System.Threading.Mutex(False, "Global\WebUpdate")
         Catch ex As ApplicationException
             MessageBox.Show("Webアップデートの起動中はデータベース再構築を行うことができません。", "エラー", MessageBoxButton.OK, MessageBoxImage.Error)
             Return
