@@ -244,10 +244,6 @@ Module mdlCommon
                                                       .chk2010, .chk2011, .chk2012, .chk2013, .chk2014, .chk2015, .chk2016, .chk2017, .chk2018, .chk2019}
                 Dim chkUpdate() As Controls.CheckBox = {.chkUpdate2004, .chkUpdate2005, .chkUpdate2006, .chkUpdate2007, .chkUpdate2008, .chkUpdate2009, .chkUpdate2010,
                                                         .chkUpdate2011, .chkUpdate2012, .chkUpdate2013, .chkUpdate2014, .chkUpdate2015, .chkUpdate2016, .chkUpdate2017, .chkUpdate2018}
-                Dim tglOrder() As Controls.Primitives.ToggleButton = {.rdoKougo, .rdoBetubetu, .rdoMondaiOnly, .rdoKaitouOnly}
-                Dim tglOutPut() As Controls.Primitives.ToggleButton = {.chkOPutFileNo, .chkOPutNendo, .chkOPutNittei, .chkOPutMemo, .chkOPutJoken, .chkOPutBunrui, .chkOPutBikou}
-                Dim tglFile() As Controls.Primitives.ToggleButton = {.rdoUpdateFileAll, .rdoUpdateFileParts, .rdoUpdateFileManual,
-                                                                     .chkUpdateFileWord, .chkUpdateFileIchitaro, .chkUpdateFilePDF, .chkUpdateFileTXT, .chkUpdateFileTXT0}
                 ' 共通設定（データフォルダ）は HKLM に書く
                 SetRegValueUAC(True, True, "", "", "")
                 For i As Integer = 0 To 19
@@ -258,31 +254,41 @@ Module mdlCommon
                     LanrimexUserSettings.Instance.support(i) = chkYear(i).IsChecked
                 Next
                 With LanrimexUserSettings.Instance
-                    If chkUpdate(0) IsNot Nothing Then .updateYear = String.Concat(chkUpdate.Select(Function(c) If(c.IsChecked, "1", "0")))
+                    If chkUpdate(0) IsNot Nothing Then .updateYear = GetCheckString("1", chkUpdate)
                     .initDocApp = If(typObject.rdoIchitaro.IsChecked, "Ichitaro", "Word")
                     If typObject.rdoAuto IsNot Nothing Then .testMakeOption = If(typObject.rdoManual.IsChecked, "Manual", "Auto")
                     If typObject.lboxPaperFormat.SelectedItem IsNot Nothing Then .defTemplate = typObject.lboxPaperFormat.SelectedItem.ToString
-                    .testMakeOrder = Math.Max(0, Array.FindIndex(tglOrder, Function(c) c.IsChecked))
+                    .testMakeOrder = If(typObject.rdoBetubetu.IsChecked, 1, If(typObject.rdoMondaiOnly.IsChecked, 2, If(typObject.rdoKaitouOnly.IsChecked, 3, 0)))
                     .testMakeHistory = If(typObject.chkHistory.IsChecked, "Yes", "No")
-                    .testOutPutInfo = String.Concat(tglOutPut.Select(Function(c) If(c.IsChecked, "1", "0")))
+                    .testOutPutInfo = GetCheckString("1", typObject.chkOPutFileNo, typObject.chkOPutNendo, typObject.chkOPutNittei, typObject.chkOPutMemo,
+                                                     typObject.chkOPutJoken, typObject.chkOPutBunrui, typObject.chkOPutBikou)
                     .zenbunKensakuPreview = If(typObject.rdoPreDspON.IsChecked, "Normal", "None")
                     .updateMode = If(typObject.rdoUpdateManual.IsChecked, 3, If(typObject.rdoUpdateWeek.IsChecked, 1, If(typObject.rdoUpdateMonth.IsChecked, 2, 0)))
-                    ' 対象が全員なら "1"、そうでなければ "3"（読むときはこれで rdoTargetAll / rdoTargetNotAll を決める）
-                    Dim sOn As String = If(typObject.rdoTargetAll.IsChecked, "1", "3")
-                    .updateFile = String.Concat(tglFile.Select(Function(c) If(c.IsChecked, sOn, "0")))
+                    ' 選んだものは対象が全員なら "1"、そうでなければ "3"（読むときはこれで rdoTargetAll / rdoTargetNotAll を決める）
+                    .updateFile = GetCheckString(If(typObject.rdoTargetAll.IsChecked, "1", "3"), typObject.rdoUpdateFileAll, typObject.rdoUpdateFileParts, typObject.rdoUpdateFileManual,
+                                                 typObject.chkUpdateFileWord, typObject.chkUpdateFileIchitaro, typObject.chkUpdateFilePDF, typObject.chkUpdateFileTXT, typObject.chkUpdateFileTXT0)
                 End With
                 pb_bUseProxy = .chkUseProxy.IsChecked
                 pb_sProxyURL = .txtProxyURL.Text.Trim
                 pb_sProxyPort = .txtProxyPort.Text.Trim
             End With
-            pb_bConfigWriteSuccess = SaveLanrimexUserSetting() AndAlso SetRegValueUAC(False, True, "", "", "")
-            If Not pb_bConfigWriteSuccess Then
+            pb_bConfigWriteSuccess = SaveLanrimexUserSetting()
+            If pb_bConfigWriteSuccess AndAlso Not SetRegValueUAC(False, True, "", "", "") Then
+                pb_bConfigWriteSuccess = False
                 MessageBox.Show("設定内容を保存できませんでした", "エラー", MessageBoxButton.OK, MessageBoxImage.Warning)
             End If
         Catch ex As Exception
             MessageBox.Show(System.Reflection.MethodBase.GetCurrentMethod().Name & "#" & Err.Number & vbCrLf & Err.Description, "エラー", MessageBoxButton.OK, MessageBoxImage.Error)
         End Try
     End Sub
+
+    ' チェックされたものを sOn、されていないものを "0" にした文字列
+    Private Function GetCheckString(ByVal sOn As String, ParamArray tgl() As Controls.Primitives.ToggleButton) As String
+        GetCheckString = ""
+        For Each c In tgl
+            GetCheckString &= If(c.IsChecked, sOn, "0")
+        Next
+    End Function
 
     ' ==============================================
     '	$Function 	: SetRegValue
