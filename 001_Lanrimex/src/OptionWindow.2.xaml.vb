@@ -146,7 +146,7 @@ Partial Public Class OptionWindow
                 ' IsChecked is Nullable(Of Boolean). A box left as Nothing makes this whole And
                 ' chain Nothing or False, so the error appears only when every year box is
                 ' definitely unchecked.
-                TabCtrOption.SelectedIndex = 3
+                TabCtrOption.SelectedIndex = 0
                 sender.Cursor = Nothing
                 sender.IsEnabled = True
                 Me.Cursor = Nothing
@@ -194,7 +194,7 @@ Partial Public Class OptionWindow
                     (Not chkUpdateFilePDF.IsChecked) And
                     (Not chkUpdateFileTXT.IsChecked) And
                     (Not chkUpdateFileTXT0.IsChecked) Then
-                    TabCtrOption.SelectedIndex = 4
+                    TabCtrOption.SelectedIndex = 1
                     sender.Cursor = Nothing
                     sender.IsEnabled = True
                     Me.Cursor = Nothing
@@ -231,7 +231,7 @@ Partial Public Class OptionWindow
                     ((Not chk2000.IsChecked) And (txtDir2000.Text.Trim.ToLower <> .dataDir(0))) Then
                     ' Switches tabs before asking, and resets the wait state so the user can
                     ' answer the prompt.
-                    TabCtrOption.SelectedIndex = 1
+                    TabCtrOption.SelectedIndex = 0
                     sender.Cursor = Nothing
                     sender.IsEnabled = True
                     Me.Cursor = Nothing
