@@ -1,3 +1,4 @@
+Imports Data = System.Data
 Imports System.Windows
 Imports System.Windows.Input
 
