@@ -310,6 +310,16 @@ Namespace C1.WPF.FlexGrid
             End Set
         End Property
 
+        ' The caption is text, as the code reads it (Header.Substring under Option Strict On).
+        Public Shadows Property Header As String
+            Get
+                Return Convert.ToString(MyBase.Header)
+            End Get
+            Set(value As String)
+                MyBase.Header = value
+            End Set
+        End Property
+
         Public Property HeaderHorizontalAlignment As HorizontalAlignment
             Get
                 Return eHeaderHorizontalAlignment
