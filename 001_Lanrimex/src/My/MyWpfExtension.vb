@@ -73,7 +73,6 @@ Namespace My
         ''' <summary>
         ''' Windows オブジェクトのスレッドセーフなプロパティを提供します。
         ''' </summary>
-        <Global.Microsoft.VisualBasic.MyGroupCollection("System.Windows.Window", "Create__Instance__", "Dispose__Instance__", "My.MyWpfExtenstionModule.Windows")> _
         <Global.System.ComponentModel.EditorBrowsable(Global.System.ComponentModel.EditorBrowsableState.Never)> _
         <Global.System.Runtime.CompilerServices.CompilerGenerated()> _
         Friend NotInheritable Class MyWindows
