@@ -108,6 +108,10 @@ Partial Public Class MainWindow
             mdlCommon.DoEvents()
 
             CopyMDB_UpdateLog(200, True)
+            ' CopyMDB_MasterToUser opens the index database, whose path GetDBFilePath sets.
+            If "" = pb_sIndexFilePath Then
+                GetDBFilePath()
+            End If
             CopyMDB_MasterToUser(True)
             My.Application.MainWindow.Visibility = Windows.Visibility.Visible
             mdlCommon.DoEvents()
@@ -190,9 +194,6 @@ Partial Public Class MainWindow
                       , "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
                 ' bErr later opens the options dialog so the data folders can be reset.
                 bErr = True
-            End If
-            If "" = pb_sIndexFilePath Then
-                GetDBFilePath()
             End If
 
             MenuESearchArea.IsChecked = True
