@@ -156,7 +156,7 @@ Partial Public Class MainWindow
                                 Exit Sub
                             End If
                             ' The volume label of the folder's drive is read. A label starting
-                            ' with the expected 8 characters also ends the loop, even if the
+                            ' with the expected 13 characters also ends the loop, even if the
                             ' folder is still missing.
                             Dim wkDirName As String = Dir(IO.Directory.GetDirectoryRoot(.dataDir(.dataDir.GetUpperBound(0))), FileAttribute.Volume)
                             If 8 <= wkDirName.Length Then
@@ -166,13 +166,13 @@ Partial Public Class MainWindow
                                         ' "LANRIMEX19M_S" for code M. Subject E also accepts the _E and
                                         ' _W labels. A label shorter than 8 characters shows the
                                         ' dialog again.
-                                        If Strings.Left(wkDirName, 8) = "Lanrimex".ToUpper & "2019".Substring(2) & "E_E" _
-                                                Or Strings.Left(wkDirName, 8) = "Lanrimex".ToUpper & "2019".Substring(2) & "E_W" _
-                                                Or Strings.Left(wkDirName, 8) = "Lanrimex".ToUpper & "2019".Substring(2) & "E_S" Then
+                                        If Strings.Left(wkDirName, 13) = "Lanrimex".ToUpper & "2019".Substring(2) & "E_E" _
+                                                Or Strings.Left(wkDirName, 13) = "Lanrimex".ToUpper & "2019".Substring(2) & "E_W" _
+                                                Or Strings.Left(wkDirName, 13) = "Lanrimex".ToUpper & "2019".Substring(2) & "E_S" Then
                                             Exit While
                                         End If
                                     Case Else
-                                        If Strings.Left(wkDirName, 8) = "Lanrimex".ToUpper & "2019".Substring(2) & MY_SUBJECT_CODE & "_S" Then
+                                        If Strings.Left(wkDirName, 13) = "Lanrimex".ToUpper & "2019".Substring(2) & MY_SUBJECT_CODE & "_S" Then
                                             Exit While
                                         End If
                                 End Select
