@@ -168,12 +168,12 @@ Module mdlCommon
         Using reg = OpenSettingKey(True)
             With LanrimexCommonSettings.Instance
                 For i As Integer = 0 To UBound(.dataDir)
-                    .dataDir(i) = GetRegValue(reg, "DataDir" & i.ToString("D2"), .dataDir(i))
+                    .dataDir(i) = LCase(GetRegValue(reg, "DataDir" & i.ToString("D2"), .dataDir(i)))   ' OptionWindow は小文字にした入力と比べる
                 Next
                 .databaseDir = GetRegValue(reg, "DatabaseDir", .databaseDir)
                 .initInstallDir = GetRegValue(reg, "InstallDir", .initInstallDir)
                 .initTempDir = GetRegValue(reg, "TempDir", .initTempDir)
-                .sourceDir = GetRegValue(reg, "SourceDir", .sourceDir)
+                .sourceDir = LCase(GetRegValue(reg, "SourceDir", .sourceDir))                  ' dataDir とドライブ名を比べる
                 .installDate = GetRegValue(reg, "InstallDate", .installDate)
                 .serialKey = GetRegValue(reg, "SerialKey", .serialKey)
                 .regKey = GetRegValue(reg, "RegKey", .regKey)
@@ -248,7 +248,7 @@ Module mdlCommon
                 SetRegValueUAC(True, True, "", "", "")
                 For i As Integer = 0 To 19
                     If txtDir(i) IsNot Nothing Then
-                        LanrimexCommonSettings.Instance.dataDir(i) = txtDir(i).Text.Trim
+                        LanrimexCommonSettings.Instance.dataDir(i) = txtDir(i).Text.Trim.ToLower
                         SetRegValueUAC(False, True, "", "DataDir" & i.ToString("D2"), LanrimexCommonSettings.Instance.dataDir(i))
                     End If
                     LanrimexUserSettings.Instance.support(i) = chkYear(i).IsChecked
