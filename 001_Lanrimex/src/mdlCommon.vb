@@ -244,10 +244,10 @@ Module mdlCommon
                                                       .chk2010, .chk2011, .chk2012, .chk2013, .chk2014, .chk2015, .chk2016, .chk2017, .chk2018, .chk2019}
                 Dim chkUpdate() As Controls.CheckBox = {.chkUpdate2004, .chkUpdate2005, .chkUpdate2006, .chkUpdate2007, .chkUpdate2008, .chkUpdate2009, .chkUpdate2010,
                                                         .chkUpdate2011, .chkUpdate2012, .chkUpdate2013, .chkUpdate2014, .chkUpdate2015, .chkUpdate2016, .chkUpdate2017, .chkUpdate2018}
-                ' 共通設定（データフォルダ）は HKLM に書く
+                ' 共通設定（データフォルダ）は HKLM に書く。変えたものだけ（一般ユーザーは変えられず、HKLM に書けない）
                 SetRegValueUAC(True, True, "", "", "")
                 For i As Integer = 0 To 19
-                    If txtDir(i) IsNot Nothing Then
+                    If txtDir(i) IsNot Nothing AndAlso txtDir(i).Text.Trim.ToLower <> LanrimexCommonSettings.Instance.dataDir(i) Then
                         LanrimexCommonSettings.Instance.dataDir(i) = txtDir(i).Text.Trim.ToLower
                         SetRegValueUAC(False, True, "", "DataDir" & i.ToString("D2"), LanrimexCommonSettings.Instance.dataDir(i))
                     End If
