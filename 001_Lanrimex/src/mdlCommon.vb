@@ -179,9 +179,11 @@ Module mdlCommon
                 .regKey = GetRegValue(reg, "RegKey", .regKey)
             End With
         End Using
-        ' 検索対象なのにデータフォルダがない年度
+        ' 検索対象なのにデータフォルダがない年度。インストール元のドライブ（ディスク）から読む今年度は除く：
+        ' それは MainWindow_Loaded がこのあと DataRefWindow でディスクを求めて確かめる
         For i As Integer = 0 To UBound(pb_bDataRefNone)
             pb_bDataRefNone(i) = LanrimexUserSettings.Instance.support(i) AndAlso LanrimexCommonSettings.Instance.dataDir(i) <> "" _
+                                 AndAlso Not (i = UBound(pb_bDataRefNone) AndAlso Left(LanrimexCommonSettings.Instance.dataDir(i), 1) = Left(LanrimexCommonSettings.Instance.sourceDir, 1)) _
                                  AndAlso Not IsExistDataDir(2000 + i, LanrimexCommonSettings.Instance.dataDir(i))
         Next
     End Sub

@@ -25,19 +25,26 @@ Public Class SettingsTests
         End With
     End Sub
 
-    ' 検索対象の年度でデータフォルダがないものは、起動時の確認で「参照できない」になる
+    ' 検索対象の年度でデータフォルダがないものは、起動時の確認で「参照できない」になる。
+    ' ただしインストール元のドライブ（ディスク）から読む今年度は、起動時に DataRefWindow がディスクを求める
     <Fact>
     Public Sub SearchedYearWithoutItsDataFolderIsReported()
         StartSubject()
         LanrimexUserSettings.Instance.support(5) = True
         LanrimexUserSettings.Instance.support(6) = True
+        SetRegValue("Select18", "True") : SetRegValue("Select19", "True")
         SetRegValueUAC(True, True, "", "", "")
         SetRegValueUAC(False, True, "", "DataDir05", IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N")))
         SetRegValueUAC(False, True, "", "DataDir06", IO.Path.GetTempPath())
+        SetRegValueUAC(False, True, "", "SourceDir", "Q:\")
+        SetRegValueUAC(False, True, "", "DataDir18", "Q:\TestDoc_P")
+        SetRegValueUAC(False, True, "", "DataDir19", "Q:\TestDoc_P")
         Assert.True(SetRegValueUAC(False, True, "", "", ""))
 
         ReadLanrimexSetting()
         Assert.True(pb_bDataRefNone(5))
         Assert.False(pb_bDataRefNone(6))
+        Assert.True(pb_bDataRefNone(18))
+        Assert.False(pb_bDataRefNone(19))
     End Sub
 End Class
