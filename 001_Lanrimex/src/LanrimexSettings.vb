@@ -62,7 +62,7 @@ Public Class LanrimexCommonSettings
     Public Property initInstallDir As String = ""
     Public Property initTempDir As String = ""                               ' Word/Ichitaro のテンプレートフォルダ
     Public Property sourceDir As String = ""                                 ' インストール元（ディスク）
-    Public Property installDate As Date = Now
+    Public Property installDate As Date                                      ' 記録がなければ最小の日付：キー登録の案内はすぐ出る
     Public Property serialKey As String = ""
     Public Property regKey As String = ""
 End Class
