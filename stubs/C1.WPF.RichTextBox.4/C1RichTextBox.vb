@@ -38,9 +38,10 @@ Namespace C1.WPF.RichTextBox
             End Get
         End Property
 
+        ' The brush of the selection highlight; the text's own background is C1TextRange.InlineBackground.
         Public WriteOnly Property SelectionBackground As Brush
             Set(value As Brush)
-                Selection.InlineBackground = value
+                SelectionBrush = value
             End Set
         End Property
 
