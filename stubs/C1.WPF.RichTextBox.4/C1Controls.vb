@@ -27,6 +27,17 @@ Namespace C1.WPF
     Public Class C1TreeView
         Inherits TreeView
 
+        ' Every item, text included, is shown in a C1TreeViewItem, and SelectedItem is that C1TreeViewItem, as its callers cast it.
+        Public Shadows ReadOnly Property SelectedItem As C1TreeViewItem
+            Get
+                Return If(TryCast(MyBase.SelectedItem, C1TreeViewItem), TryCast(ItemContainerGenerator.ContainerFromItem(MyBase.SelectedItem), C1TreeViewItem))
+            End Get
+        End Property
+
+        Protected Overrides Function GetContainerForItemOverride() As DependencyObject
+            Return New C1TreeViewItem
+        End Function
+
         ' The point is in the coordinates of the window that holds the tree, as its callers pass it.
         Public Function GetNode(point As Point) As C1TreeViewItem
             Dim w As Window = Window.GetWindow(Me)
