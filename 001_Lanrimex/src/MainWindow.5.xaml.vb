@@ -329,8 +329,8 @@ Partial Public Class MainWindow
                     aDataTable.Rows(nRow).ItemArray = aRowT2
                     aDataTable.Rows(nRow - 1).ItemArray = aRowT
                     .ItemsSource = aDataTable.AsDataView
-                    ' Applies the identity order here, while the add path applies the saved order.
-                    InitializeWelGrid("0123456789ABCDEFGHIJKL")
+                    ' The copied table keeps the saved column order, so the saved order is applied.
+                    InitializeWelGrid(LanrimexUserSettings.Instance.columnsOrderWel)
                     .Select(nRow - 1, .Selection.Column, True)
                 End If
             End With
@@ -353,7 +353,7 @@ Partial Public Class MainWindow
                     aDataTable.Rows(nRow).ItemArray = aRowT2
                     aDataTable.Rows(nRow + 1).ItemArray = aRowT
                     .ItemsSource = aDataTable.AsDataView
-                    InitializeWelGrid("0123456789ABCDEFGHIJKL")
+                    InitializeWelGrid(LanrimexUserSettings.Instance.columnsOrderWel)
                     .Select(nRow + 1, .Selection.Column, True)
                 End If
             End With
