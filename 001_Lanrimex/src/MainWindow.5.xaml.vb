@@ -284,7 +284,7 @@ Partial Public Class MainWindow
                         End If
                         If GetStringFromGrid(fgResult, aRow.Index, "編集") <> pv_sHensyuExist Then
                             MessageBox.Show("編集なしの問題はテストトレイに入れられません。", "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
-                        ElseIf OpenWpFile(False, fgResult, True, False) = False Then
+                        ElseIf OpenWpFileWithRow(False, fgResult, aRow.Index, True) = False Then
                             MessageBox.Show("ワープロファイルが参照先にないためテストトレイに入れられません。", "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
                         Else
                             ' False is reported as a duplicate, which matches the 問題コード check in
