@@ -326,8 +326,8 @@ Partial Public Class MainWindow
 
             dvResult(nRow)("メモ") = sMemo
             Try
-                dvWel.Sort = "問題コード"
-                dvWel.FindRows(sDaimon).First()("メモ") = sMemo
+                Dim dvFind As New DataView(dvWel.Table, "", "問題コード", DataViewRowState.CurrentRows)
+                dvFind.FindRows(sDaimon).First()("メモ") = sMemo
             Catch ex As Exception
             End Try
         Catch ex As Exception
