@@ -39,6 +39,7 @@ Partial Public Class MainWindow
                 tvHistory.Items.Clear()
             Else
                 '履歴無し
+                tvHistory.Items.Clear()
                 tvHistory.Items.Add("履歴")
                 Exit Sub
             End If
