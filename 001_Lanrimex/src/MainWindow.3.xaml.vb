@@ -84,6 +84,11 @@ Partial Public Class MainWindow
                 End If
             End If
 
+            ' SetKamokuSentaku (its subject's category list) and CopyMDB_MasterToUser open the
+            ' index database, whose path GetDBFilePath sets.
+            If "" = pb_sIndexFilePath Then
+                GetDBFilePath()
+            End If
             SetKamokuSentaku()
             SetToolTips()
             ' 1 selects the medium size and 2 the large size. Any other stored value falls back to
@@ -108,10 +113,6 @@ Partial Public Class MainWindow
             mdlCommon.DoEvents()
 
             CopyMDB_UpdateLog(200, True)
-            ' CopyMDB_MasterToUser opens the index database, whose path GetDBFilePath sets.
-            If "" = pb_sIndexFilePath Then
-                GetDBFilePath()
-            End If
             CopyMDB_MasterToUser(True)
             My.Application.MainWindow.Visibility = Windows.Visibility.Visible
             mdlCommon.DoEvents()
