@@ -4,6 +4,6 @@
 Public Class VersionWindow
     Public Sub New()
         InitializeComponent()
-        lblVersion.Content = My.Application.Info.ProductName & " " & My.Application.Info.Version.ToString
+        lblVersion.Content = My.Application.Info.ProductName & " " & LanrimexSettings.Instance.subjectNameJP & " Ver " & My.Application.Info.Version.ToString(2)
     End Sub
 End Class

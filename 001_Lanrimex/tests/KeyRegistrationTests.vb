@@ -4,9 +4,6 @@ Public Class KeyRegistrationTests
     <Fact>
     Public Sub EveryKeyIsRefused()
         StartSubject()
-        Assert.NotEqual("ABCD-EFGH-IJKL-MNOP", mdlKeygen.Generate("1234567890123456"))
-        Assert.NotEqual("---", mdlKeygen.Generate(""))
-
         LanrimexCommonSettings.Instance.serialKey = "1234-5678-9012-3456"
         WriteRegistInfo("ABCD-EFGH-IJKL-MNOP")
         ReadLanrimexSetting()

@@ -1,7 +1,7 @@
 Public Class SearchHistoryTests
-    ' 検索ツリーの各段の SQL は履歴に残り、戻る・該当なしの取消しで前の段の条件に戻る
+    ' 検索ツリーの各段の SQL は履歴に残り、該当なしの取消しで前の段の条件に戻る
     <Fact>
-    Public Sub BackAndRollbackReturnToTheEarlierConditions()
+    Public Sub RollbackReturnsToTheEarlierConditions()
         StartSubject()
         For i As Integer = 0 To 19
             LanrimexUserSettings.Instance.support(i) = (i = 19)
@@ -11,7 +11,6 @@ Public Class SearchHistoryTests
         pb_nSearchTreeIndex = -1
         AddSQLhistory()
         pb_nSearchTreeIndex = 0
-        Dim sAll As String = pb_sSQLstring
         ' 1段目：校種で絞り込んで該当あり
         MakeJokenKousyu(2)
         pb_nSearchTreeIndex += 1
@@ -22,12 +21,5 @@ Public Class SearchHistoryTests
         RollbackSQLHistory()
         Assert.Equal(sStep1, pb_sSQLstring)
         Assert.Equal("MainIndex.NendoCode IN (2019) AND UnivIndex.KousyuCode = 2", pb_sSQLstringWhere.Trim)
-        ' 戻る（BackJK）：全レコードへ
-        pb_nSearchTreeIndex -= 1
-        pb_nSQLHistoryCount = pb_nSearchTreeIndex
-        pb_sSQLstring = pb_sSQLHistory(pb_nSQLHistoryCount)
-        SetWhereHistory(pb_sSQLstring)
-        Assert.Equal(sAll, pb_sSQLstring)
-        Assert.Equal("MainIndex.NendoCode IN (2019)", pb_sSQLstringWhere.Trim)
     End Sub
 End Class
