@@ -122,6 +122,8 @@ namespace LanrimexCopyTool
             App.bTXT = chkTXT.IsChecked.Value;
             App.bTXT0 = chkTXT0.IsChecked.Value;
             App.bTIF = chkTIF.IsChecked.Value;
+            // These discs have no VOICE folder; a choice left from an earlier disc must not carry over.
+            App.bVOICE = false;
 
             // At least one format must be ticked. If none is, the dialog stays open.
             if(!App.bWord && !App.bIchitaro && !App.bPDF && !App.bTXT && !App.bTXT0 && !App.bTIF)

@@ -24,6 +24,13 @@ namespace LanrimexCopyTool
 			if (App.CommandLineArgs.Length > 0)
 			{
 				string sCmd = string.Join(" ", App.CommandLineArgs);
+				// Read first, so that App restarts the path on every exit, a refused start included.
+				if (sCmd.ToLower().IndexOf("/restart:") > -1)
+				{
+					// Everything after "/restart:" is kept, spaces included, so it must come last
+					// on the command line.
+					App.sRebootProcess = sCmd.Substring(sCmd.ToLower().IndexOf("/restart:") + "/restart:".Length);
+				}
 				if (sCmd.ToLower().IndexOf("/setup:") > -1)
 				{
 					if (MessageBoxResult.Yes != MessageBox.Show("問題データもインストールしますか？", "Xamコピーツール", MessageBoxButton.YesNo, MessageBoxImage.Question, MessageBoxResult.Yes, MessageBoxOptions.ServiceNotification))
@@ -207,16 +214,6 @@ namespace LanrimexCopyTool
 			{
 				Show();
 				btnCopyClick();
-			}
-			if (App.CommandLineArgs.Length > 0)
-			{
-				string sCmd = string.Join(" ", App.CommandLineArgs);
-				if (sCmd.ToLower().IndexOf("/restart:") > -1)
-				{
-					// Everything after "/restart:" is kept, spaces included, so it must come last
-					// on the command line.
-					App.sRebootProcess = sCmd.Substring(sCmd.ToLower().IndexOf("/restart:") + "/restart:".Length);
-				}
 			}
 			if (App.bIsLanrimexInstall)
 			{
@@ -909,7 +906,8 @@ namespace LanrimexCopyTool
 					{
 						MoveSelectDataWindow selDataDlg = new MoveSelectDataWindow(); 
 						selDataDlg.Owner = this;
-						selDataDlg.ShowDialog();
+						// With nothing to list the window has warned and closed itself, and reads as a cancel.
+						if (selDataDlg.lstStoredData.Items.Count > 0) selDataDlg.ShowDialog();
 						if (selDataDlg.IsCancel) return;
 						nIndex += 1;
 					}
@@ -1102,7 +1100,8 @@ namespace LanrimexCopyTool
 					{
 						DeleteSelectDataWindow selDataDlg = new DeleteSelectDataWindow();
 						selDataDlg.Owner = this;
-						selDataDlg.ShowDialog();
+						// With nothing to list the window has warned and closed itself, and reads as a cancel.
+						if (selDataDlg.lstStoredData.Items.Count > 0) selDataDlg.ShowDialog();
 						if (selDataDlg.IsCancel) return;
 						nIndex += 1;
 					}

@@ -111,6 +111,9 @@ namespace LanrimexCopyTool
                         // that the 8-letter prefix check below cannot go past the end for short
                         // labels. For example "lanrimex09b_s" becomes "LANRIMEX09B_S".
                         string sVolume = info.VolumeLabel.ToUpper().Trim().PadRight(8);
+                        // The rules below read up to offset 12. They read the label padded with '0' to 13
+                        // characters, so that a shorter LANRIMEX label matches none of them and is an unknown disc.
+                        string sLabel = sVolume.PadRight(13, '0');
                         Console.WriteLine(sVolume);
 
                         // In install mode, only the required disc is accepted and any other CD
@@ -169,7 +172,7 @@ namespace LanrimexCopyTool
                         // layout (nCDVer 2). For example LANRIMEX12E_200 gives year 2012 and subject
                         // English. Character 12 is '2' here, so the English sub-switch always takes
                         // its default branch. A non-numeric year position makes int.Parse throw.
-                        if (sVolume.Substring(0, 8).Equals("LANRIMEX") && int.Parse(sVolume.Substring(8, 2)) >= 6 && int.Parse(sVolume.Substring(8, 2)) <= 18 && sVolume.Substring(11).Equals("_200"))
+                        if (sLabel.Substring(0, 8).Equals("LANRIMEX") && int.Parse(sLabel.Substring(8, 2)) >= 6 && int.Parse(sLabel.Substring(8, 2)) <= 18 && sLabel.Substring(11).Equals("_200"))
                         {
                             // An unlisted subject letter falls through without returning, and the
                             // drive is then treated as an unrecognised disc.
@@ -280,11 +283,11 @@ namespace LanrimexCopyTool
                                 return true;
                             }
                         }
-                        else if (sVolume.Substring(0, 8).Equals("LANRIMEX") && int.Parse(sVolume.Substring(8, 2)) >= 6 && int.Parse(sVolume.Substring(8, 2)) <= 18 && sVolume.Substring(11, 1).Equals("_") &&
-                        (((!sVolume.Substring(10, 1).Equals("E") && sVolume.Substring(12, 1).Equals("S"))) ||
-                        (sVolume.Substring(10, 1).Equals("E") && ((("EWS".IndexOf(sVolume.Substring(12, 1)) > -1) && (11 <= int.Parse(sVolume.Substring(8, 2)) && int.Parse(sVolume.Substring(8, 2)) <= 18)) ||
-                        (("EW".IndexOf(sVolume.Substring(12, 1)) > -1) && (7 <= int.Parse(sVolume.Substring(8, 2)) && int.Parse(sVolume.Substring(8, 2)) <= 10)) ||
-                        (("S".IndexOf(sVolume.Substring(12, 1)) > -1) && (6 == int.Parse(sVolume.Substring(8, 2))))))))
+                        else if (sLabel.Substring(0, 8).Equals("LANRIMEX") && int.Parse(sLabel.Substring(8, 2)) >= 6 && int.Parse(sLabel.Substring(8, 2)) <= 18 && sLabel.Substring(11, 1).Equals("_") &&
+                        (((!sLabel.Substring(10, 1).Equals("E") && sLabel.Substring(12, 1).Equals("S"))) ||
+                        (sLabel.Substring(10, 1).Equals("E") && ((("EWS".IndexOf(sLabel.Substring(12, 1)) > -1) && (11 <= int.Parse(sLabel.Substring(8, 2)) && int.Parse(sLabel.Substring(8, 2)) <= 18)) ||
+                        (("EW".IndexOf(sLabel.Substring(12, 1)) > -1) && (7 <= int.Parse(sLabel.Substring(8, 2)) && int.Parse(sLabel.Substring(8, 2)) <= 10)) ||
+                        (("S".IndexOf(sLabel.Substring(12, 1)) > -1) && (6 == int.Parse(sLabel.Substring(8, 2))))))))
                         {
                             if ("BCEGHJMPVWT".IndexOf(sVolume.Substring(10, 1)) > -1)
                             {
@@ -396,7 +399,7 @@ namespace LanrimexCopyTool
                             App.nCDVer = 1;
                             return true;
                         }
-                        else if (sVolume.Substring(0, 8).Equals("LANRIMEX") && int.Parse(sVolume.Substring(8, 2)) <= 5 && sVolume.Substring(10, 2).Equals("V2"))
+                        else if (sLabel.Substring(0, 8).Equals("LANRIMEX") && int.Parse(sLabel.Substring(8, 2)) <= 5 && sLabel.Substring(10, 2).Equals("V2"))
                         {
                             App.sCDVolume = sVolume;
                             App.sDrive = info.Name.Substring(0, 1);
@@ -408,7 +411,7 @@ namespace LanrimexCopyTool
                             App.nCDVer = 2;
                             return true;
                         }
-                        else if (sVolume.Substring(0, 8).Equals("LANRIMEX") && int.Parse(sVolume.Substring(8, 2)) <= 5 && (sVolume.Substring(11, 2).Equals("_S") && (("BCEGHJMPVW".IndexOf(sVolume.Substring(10, 1))) > -1)))
+                        else if (sLabel.Substring(0, 8).Equals("LANRIMEX") && int.Parse(sLabel.Substring(8, 2)) <= 5 && (sLabel.Substring(11, 2).Equals("_S") && (("BCEGHJMPVW".IndexOf(sLabel.Substring(10, 1))) > -1)))
                         {
                             App.sCDVolume = sVolume;
                             App.sDrive = info.Name.Substring(0, 1);
