@@ -38,15 +38,44 @@ Namespace C1.WPF
             Return New C1TreeViewItem
         End Function
 
-        ' The point is in the coordinates of the window that holds the tree, as its callers pass it.
+        ' Empty space hits the control's Border, as its callers test for: the scroll viewer inside draws no background of its own.
+        Public Overrides Sub OnApplyTemplate()
+            MyBase.OnApplyTemplate()
+            Dim d As DependencyObject = Me
+            Do While d IsNot Nothing AndAlso TypeOf d IsNot ScrollViewer
+                d = If(0 < VisualTreeHelper.GetChildrenCount(d), VisualTreeHelper.GetChild(d, 0), Nothing)
+            Loop
+            If d IsNot Nothing Then CType(d, ScrollViewer).Background = Nothing
+        End Sub
+
+        ' The point is in the coordinates of the window that holds the tree, as its callers pass it; the shown node whose row is nearest to it is returned.
         Public Function GetNode(point As Point) As C1TreeViewItem
             Dim w As Window = Window.GetWindow(Me)
-            Dim hit As HitTestResult = VisualTreeHelper.HitTest(Me, If(w Is Nothing, point, w.TranslatePoint(point, Me)))
-            Dim d As DependencyObject = If(hit Is Nothing, Nothing, hit.VisualHit)
-            Do While d IsNot Nothing AndAlso TypeOf d IsNot C1TreeViewItem
-                d = VisualTreeHelper.GetParent(d)
-            Loop
-            Return TryCast(d, C1TreeViewItem)
+            Dim y As Double = If(w Is Nothing, point, w.TranslatePoint(point, Me)).Y
+            Dim nearest As C1TreeViewItem = Nothing
+            Dim dNearest As Double = Double.MaxValue
+            For Each node As C1TreeViewItem In RealizedNodes(Me)
+                Dim header As FrameworkElement = TryCast(node.Template?.FindName("PART_Header", node), FrameworkElement)
+                If header Is Nothing OrElse Not header.IsVisible Then Continue For
+                Dim row As Rect = header.TransformToAncestor(Me).TransformBounds(New Rect(header.RenderSize))
+                Dim d As Double = Math.Max(0, Math.Max(row.Top - y, y - row.Bottom))
+                If d < dNearest Then
+                    nearest = node
+                    dNearest = d
+                End If
+            Next
+            Return nearest
+        End Function
+
+        Private Shared Iterator Function RealizedNodes(parent As ItemsControl) As IEnumerable(Of C1TreeViewItem)
+            For i As Integer = 0 To parent.Items.Count - 1
+                Dim node As C1TreeViewItem = TryCast(parent.ItemContainerGenerator.ContainerFromIndex(i), C1TreeViewItem)
+                If node Is Nothing Then Continue For
+                Yield node
+                For Each child As C1TreeViewItem In RealizedNodes(node)
+                    Yield child
+                Next
+            Next
         End Function
     End Class
 

@@ -128,9 +128,7 @@ Namespace C1.WPF.FlexGrid
 
         Public ReadOnly Property Selection As CellRange
             Get
-                Dim nRow As Integer = SelectedIndex
-                If nRow < 0 AndAlso 0 < SelectedCells.Count Then nRow = Items.IndexOf(SelectedCells(0).Item)
-                Return New CellRange(nRow, If(CurrentColumn Is Nothing, -1, CurrentColumn.DisplayIndex))
+                Return New CellRange(If(CurrentColumn Is Nothing, -1, CurrentColumn.DisplayIndex))
             End Get
         End Property
 
@@ -217,8 +215,9 @@ Namespace C1.WPF.FlexGrid
 
         Protected Overrides Sub OnSelectedCellsChanged(e As SelectedCellsChangedEventArgs)
             MyBase.OnSelectedCellsChanged(e)
-            Dim range As CellRange = Selection
-            RaiseEvent SelectionChanged(Me, New CellRangeEventArgs(range.Row, range.Column))
+            Dim nRow As Integer = SelectedIndex
+            If nRow < 0 AndAlso 0 < SelectedCells.Count Then nRow = Items.IndexOf(SelectedCells(0).Item)
+            RaiseEvent SelectionChanged(Me, New CellRangeEventArgs(nRow, Selection.Column))
         End Sub
 
     End Class
@@ -236,8 +235,10 @@ Namespace C1.WPF.FlexGrid
         Private bForeground As Brush
         Private eHeaderHorizontalAlignment As HorizontalAlignment
 
+        ' The program edits no cell by typing, so no edit is ever left open; a check box cell is toggled by the grid's click.
         Public Sub New()
             MinWidth = 0
+            IsReadOnly = True
             CellStyle = New CellStyle(Me)
         End Sub
 
@@ -381,29 +382,26 @@ Namespace C1.WPF.FlexGrid
         Protected Overrides Sub RefreshCellContent(element As FrameworkElement, propertyName As String)
             Dim cell As DataGridCell = TryCast(element, DataGridCell)
             If cell IsNot Nothing AndAlso propertyName = "Content" Then
-                cell.Content = CellElement(cell.DataContext, cell.IsEditing)
+                cell.Content = CellElement(cell.DataContext)
             Else
                 MyBase.RefreshCellContent(element, propertyName)
             End If
         End Sub
 
         Protected Overrides Function GenerateElement(cell As DataGridCell, dataItem As Object) As FrameworkElement
-            Return CellElement(dataItem, False)
+            Return CellElement(dataItem)
         End Function
 
         Protected Overrides Function GenerateEditingElement(cell As DataGridCell, dataItem As Object) As FrameworkElement
-            Return CellElement(dataItem, True)
+            Return CellElement(dataItem)
         End Function
 
-        Private Function CellElement(dataItem As Object, bEditing As Boolean) As FrameworkElement
+        Private Function CellElement(dataItem As Object) As FrameworkElement
             Dim b As New Binding(If(TypeOf dataItem Is Row, "[" & Key & "]", Key)) With {.StringFormat = sFormat}
             Dim element As FrameworkElement
             If tDataType Is GetType(Boolean) Then
                 element = New CheckBox With {.IsHitTestVisible = False}
                 element.SetBinding(CheckBox.IsCheckedProperty, b)
-            ElseIf bEditing Then
-                element = New TextBox
-                element.SetBinding(TextBox.TextProperty, b)
             Else
                 element = New TextBlock With {.TextDecorations = CellStyle.TextDecorations}
                 If bForeground IsNot Nothing Then CType(element, TextBlock).Foreground = bForeground
@@ -534,8 +532,9 @@ Namespace C1.WPF.FlexGrid
             oGrid.Items.Clear()
         End Sub
 
+        ' A bound grid's rows are read from its DataView, which holds the view's sort and filter and, unlike the view, may be read while its refresh is deferred.
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return oGrid.Items.Cast(Of Object).Select(AddressOf RowOf).ToList().GetEnumerator()
+            Return If(oGrid.ItemsSource, oGrid.Items).Cast(Of Object).Select(AddressOf RowOf).ToList().GetEnumerator()
         End Function
     End Class
 
@@ -583,12 +582,10 @@ Namespace C1.WPF.FlexGrid
     End Class
 
     Public Structure CellRange
-        Public Sub New(row As Integer, column As Integer)
-            Me.Row = row
+        Public Sub New(column As Integer)
             Me.Column = column
         End Sub
 
-        Public ReadOnly Property Row As Integer
         Public ReadOnly Property Column As Integer
     End Structure
 
