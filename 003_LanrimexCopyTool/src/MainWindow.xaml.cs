@@ -905,9 +905,12 @@ namespace LanrimexCopyTool
 					if (nIndex == 0)
 					{
 						MoveSelectDataWindow selDataDlg = new MoveSelectDataWindow(); 
-						selDataDlg.Owner = this;
 						// With nothing to list the window has warned and closed itself, and reads as a cancel.
-						if (selDataDlg.lstStoredData.Items.Count > 0) selDataDlg.ShowDialog();
+						if (selDataDlg.lstStoredData.Items.Count > 0)
+						{
+							selDataDlg.Owner = this;
+							selDataDlg.ShowDialog();
+						}
 						if (selDataDlg.IsCancel) return;
 						nIndex += 1;
 					}
@@ -1099,9 +1102,12 @@ namespace LanrimexCopyTool
 					if (nIndex == 0)
 					{
 						DeleteSelectDataWindow selDataDlg = new DeleteSelectDataWindow();
-						selDataDlg.Owner = this;
 						// With nothing to list the window has warned and closed itself, and reads as a cancel.
-						if (selDataDlg.lstStoredData.Items.Count > 0) selDataDlg.ShowDialog();
+						if (selDataDlg.lstStoredData.Items.Count > 0)
+						{
+							selDataDlg.Owner = this;
+							selDataDlg.ShowDialog();
+						}
 						if (selDataDlg.IsCancel) return;
 						nIndex += 1;
 					}

@@ -38,27 +38,29 @@ Namespace C1.WPF
             Return New C1TreeViewItem
         End Function
 
-        ' Empty space hits the control's Border, as its callers test for: the scroll viewer inside draws no background of its own.
-        Public Overrides Sub OnApplyTemplate()
-            MyBase.OnApplyTemplate()
-            Dim d As DependencyObject = Me
-            Do While d IsNot Nothing AndAlso TypeOf d IsNot ScrollViewer
-                d = If(0 < VisualTreeHelper.GetChildrenCount(d), VisualTreeHelper.GetChild(d, 0), Nothing)
-            Loop
-            If d IsNot Nothing Then CType(d, ScrollViewer).Background = Nothing
-        End Sub
+        ' Off every shown node's row the control's own Border is hit, as its callers test for empty space; on a row, what WPF hits there.
+        Public Shadows Function InputHitTest(point As Point) As IInputElement
+            Dim dDistance As Double
+            If NearestNode(point.Y, dDistance) Is Nothing OrElse 0 < dDistance Then Return TryCast(VisualTreeHelper.GetChild(Me, 0), IInputElement)
+            Return MyBase.InputHitTest(point)
+        End Function
 
         ' The point is in the coordinates of the window that holds the tree, as its callers pass it; the shown node whose row is nearest to it is returned.
         Public Function GetNode(point As Point) As C1TreeViewItem
             Dim w As Window = Window.GetWindow(Me)
-            Dim y As Double = If(w Is Nothing, point, w.TranslatePoint(point, Me)).Y
+            Return NearestNode(If(w Is Nothing, point, w.TranslatePoint(point, Me)).Y, Nothing)
+        End Function
+
+        Private Function NearestNode(y As Double, ByRef dNearest As Double) As C1TreeViewItem
             Dim nearest As C1TreeViewItem = Nothing
-            Dim dNearest As Double = Double.MaxValue
+            dNearest = Double.MaxValue
             For Each node As C1TreeViewItem In RealizedNodes(Me)
-                Dim header As FrameworkElement = TryCast(node.Template?.FindName("PART_Header", node), FrameworkElement)
-                If header Is Nothing OrElse Not header.IsVisible Then Continue For
-                Dim row As Rect = header.TransformToAncestor(Me).TransformBounds(New Rect(header.RenderSize))
-                Dim d As Double = Math.Max(0, Math.Max(row.Top - y, y - row.Bottom))
+                If Not node.IsVisible Then Continue For
+                ' A node's own row runs from its top to its shown child nodes, or to its bottom.
+                Dim top As Double = node.TranslatePoint(New Point(), Me).Y
+                Dim items As FrameworkElement = TryCast(node.Template?.FindName("ItemsHost", node), FrameworkElement)
+                Dim bottom As Double = top + If(items IsNot Nothing AndAlso items.IsVisible, items.TranslatePoint(New Point(), node).Y, node.ActualHeight)
+                Dim d As Double = Math.Max(0, Math.Max(top - y, y - bottom))
                 If d < dNearest Then
                     nearest = node
                     dNearest = d
