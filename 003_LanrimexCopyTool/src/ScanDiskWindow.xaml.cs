@@ -107,9 +107,8 @@ namespace LanrimexCopyTool
 
                     if (info.DriveType == System.IO.DriveType.CDRom && info.IsReady)
                     {
-                        // The label is upper-cased, trimmed and padded to at least 8 characters so
-                        // that the 8-letter prefix check below cannot go past the end for short
-                        // labels. For example "lanrimex09b_s" becomes "LANRIMEX09B_S".
+                        // The label is upper-cased, trimmed and padded to at least 8 characters.
+                        // For example "lanrimex09b_s" becomes "LANRIMEX09B_S".
                         string sVolume = info.VolumeLabel.ToUpper().Trim().PadRight(8);
                         // The rules below read up to offset 12. They read the label padded with '0' to 13
                         // characters, so that a shorter LANRIMEX label matches none of them and is an unknown disc.
