@@ -316,8 +316,12 @@ namespace LanrimexCopyTool
 					if ((int.Parse(App.sNendo) < 2006) && (App.nCDVer == 2))
 					{
 						CopySelectItemV2Window siV2Win = new CopySelectItemV2Window();
-						siV2Win.Owner = this;
-						siV2Win.ShowDialog();
+						// With no subject to offer, the constructor closes the window and leaves IsCancel false.
+						if (siV2Win.IsCancel)
+						{
+							siV2Win.Owner = this;
+							siV2Win.ShowDialog();
+						}
 						if (siV2Win.IsCancel)
 						{
 							return;
