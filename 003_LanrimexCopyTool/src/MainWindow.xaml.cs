@@ -623,9 +623,9 @@ namespace LanrimexCopyTool
 								regKey.SetValue("DataDir" + (int.Parse(App.sNendo) - 2000).ToString("D2"), App.sDstPath);
 								if (int.Parse(App.sNendo) == 2018)
 								{
-									// A status of "2" is written after a copy. IsExistCopydata
-									// reads this back for 2018 discs.
-									regKey.SetValue("CopyStatus" + 18.ToString("D2"), "2");
+									// The disc version is written as the status after a copy.
+									// IsExistCopydata reads this back for 2018 discs.
+									regKey.SetValue("CopyStatus" + 18.ToString("D2"), App.nCDVer.ToString());
 								}
 							}
 						}
@@ -647,7 +647,7 @@ namespace LanrimexCopyTool
 									regKey.SetValue("DataDir" + (int.Parse(App.sNendo) - 2000).ToString("D2"), App.sDstPath);
 									if (int.Parse(App.sNendo) == 2018)
 									{
-										regKey.SetValue("CopyStatus" + 18.ToString("D2"), "2");
+										regKey.SetValue("CopyStatus" + 18.ToString("D2"), App.nCDVer.ToString());
 									}
 								}
 							}
