@@ -10,6 +10,8 @@ Imports LinqToXaml
 Imports System.Windows.Threading
 Imports System.IO
 Imports System.Data.OleDb
+Imports CommonModule.StockFunctions
+Imports CommonModule
 Partial Public Class MainWindow
     Inherits Window
 

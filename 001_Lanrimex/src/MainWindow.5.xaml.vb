@@ -2,6 +2,12 @@ Imports System.Text
 Imports System.IO
 Imports System.Windows
 Imports System.Windows.Input
+Imports System.Drawing.Printing
+Imports System.Windows.Xps
+Imports System.Windows.Controls.PrintDialog
+Imports Lanrimex.Func.xFunc
+Imports Lanrimex.Func.xBtn
+Imports Lanrimex.Func.xHistory
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window

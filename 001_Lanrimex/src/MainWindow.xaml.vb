@@ -8,6 +8,7 @@ Imports System.Security.Cryptography
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
+#Region "フィールド"
     ''' <summary>
     ''' STR_TREENOT and STR_TREENOTEND form one pair. Each label ending in " [" pairs with a closing
     ''' "]" constant. Editing one side alone leaves unbalanced brackets in any text built from them.
@@ -108,5 +109,7 @@ Partial Public Class MainWindow
     Private Const TOKEN_CHAR As String = "[^0-9A-Za-z０-９Ａ-Ｚａ-ｚ_＿]"
 
     Private Const SAKUIN_TOP_BOLD As Integer = 3
+
+#End Region
 
 End Class

@@ -1,5 +1,7 @@
 Imports System.Windows
 Imports System.Windows.Controls
+Imports System.Runtime.InteropServices.Marshal
+Imports Lanrimex.Core.Config
 
 Partial Public Class OptionWindow
     Inherits System.Windows.Window

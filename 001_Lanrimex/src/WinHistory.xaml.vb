@@ -5,6 +5,7 @@ Imports System.Windows.Input
 Imports C1.WPF
 Imports Microsoft.WindowsAPICodePack.Dialogs
 Imports Lanrimex.Ole.Edit
+Imports Microsoft.WindowsAPICodePack
 
 Partial Public Class MainWindow
     Inherits System.Windows.Window

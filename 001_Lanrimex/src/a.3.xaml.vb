@@ -2,8 +2,8 @@ Option Explicit On
 Option Strict On
 
 Imports System.Windows
-Imports System.Windows.Media
-Imports System.Windows.Threading
+Imports System.Windows.Media   '  必要（FontSizeプロパティーのため）
+Imports System.Windows.Threading   'タイマー使用のため
 Imports C1.WPF.FlexGrid
 
 Partial Public Class MainWindow

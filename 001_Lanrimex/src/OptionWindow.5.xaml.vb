@@ -1,4 +1,0 @@
-Partial Public Class OptionWindow
-    Inherits System.Windows.Window
-
-End Class

@@ -1,6 +1,0 @@
-Imports LinqToXaml
-
-Partial Public Class MainWindow
-    Inherits System.Windows.Window
-
-End Class

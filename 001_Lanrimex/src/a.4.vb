@@ -1,4 +1,0 @@
-Partial Public Class MainWindow
-    Inherits System.Windows.Window
-
-End Class
