@@ -357,7 +357,7 @@ End Namespace
 Partial Class Application
     Inherits Global.System.Windows.Application
     ''' <summary>
-    ''' This Partial Class merges with the Application class declared in xamcls_App.xaml.vb. It
+    ''' This Partial Class merges with the Application class declared in Application.xaml.vb. It
     ''' adds the Info property to the same type that clsBoot.main instantiates.
     ''' </summary>
     <Global.System.Diagnostics.CodeAnalysis.SuppressMessageAttribute("Microsoft.Performance", "CA1811:AvoidUncalledPrivateCode")> _
