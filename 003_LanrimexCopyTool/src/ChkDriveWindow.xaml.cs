@@ -68,7 +68,7 @@ namespace LanrimexCopyTool
                     {
                         // The key path is built from the fixed year 18 and the subject's English
                         // name, for example SOFTWARE\LANRILOR\Lanrimex2018\Biology.
-                        using (RegistryKey key2 = key1.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + 18.ToString("D2") + @"\" + App.sKamokuCdName, RegistryKeyPermissionCheck.Default))
+                        using (RegistryKey key2 = key1.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + App.SearchYearEnd.ToString("D2") + @"\" + App.sKamokuCdName, RegistryKeyPermissionCheck.Default))
                         {
                             // The value name holds the two-digit year taken from sNendo, so "2009"
                             // reads DataDir09. A missing value gives an empty source path. A

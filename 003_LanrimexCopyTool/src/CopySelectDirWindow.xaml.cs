@@ -161,11 +161,11 @@ namespace LanrimexCopyTool
             {
                 using(RegistryKey rkLocalMachine = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32))
                 {
-                    using(RegistryKey rkLANRILOR = rkLocalMachine.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + 18.ToString("D2") + @"\" + App.sKamokuCdName, RegistryKeyPermissionCheck.Default))
+                    using(RegistryKey rkLANRILOR = rkLocalMachine.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + App.SearchYearEnd.ToString("D2") + @"\" + App.sKamokuCdName, RegistryKeyPermissionCheck.Default))
                     {
                         // The default folder always comes from the fixed "18" value name, whatever
                         // year is selected.
-                        sDefaultDir = rkLANRILOR.GetValue("DataDir" + 18.ToString("D2"), "").ToString().ToUpper();
+                        sDefaultDir = rkLANRILOR.GetValue("DataDir" + App.SearchYearEnd.ToString("D2"), "").ToString().ToUpper();
                         // The value name uses the last two digits of the year, e.g. App.sNendo
                         // "2019" gives "DataDir19". App.sNendo must parse as an int.
                         sDataDir    = rkLANRILOR.GetValue("DataDir" + (int.Parse(App.sNendo) - 2000).ToString("D2"), "").ToString().ToUpper();

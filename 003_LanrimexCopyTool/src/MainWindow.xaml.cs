@@ -54,7 +54,7 @@ namespace LanrimexCopyTool
 				}
 			}
 			// The year is built from 18 in two digits, so the key is "Software\LANRILOR\Lanrimex2018".
-			string sRegKeyPath = @"Software\LANRILOR\Lanrimex20" + 18.ToString("D2");
+			string sRegKeyPath = @"Software\LANRILOR\Lanrimex20" + App.SearchYearEnd.ToString("D2");
 			bool bFind = false;
 			// The 32-bit registry view is opened explicitly, so a 64-bit process reads the same
 			// keys as the 32-bit installer.
@@ -199,8 +199,8 @@ namespace LanrimexCopyTool
 			// With no admin-level subject at all, the tool cannot continue and closes at once.
 			if (!bFind)
 			{
-				MessageBox.Show("Lanrimex20" + 18.ToString("D2") + "がインストールされていないか、" + Environment.NewLine +
-								"Lanrimex20" + 18.ToString("D2") + "をインストールした管理者権限でログインしていないため、" + Environment.NewLine +
+				MessageBox.Show("Lanrimex20" + App.SearchYearEnd.ToString("D2") + "がインストールされていないか、" + Environment.NewLine +
+								"Lanrimex20" + App.SearchYearEnd.ToString("D2") + "をインストールした管理者権限でログインしていないため、" + Environment.NewLine +
 								"続行することができません。" + Environment.NewLine +
 								"お確かめの上で再度お試しください。",
 					"Xamコピーツール", MessageBoxButton.OK, MessageBoxImage.Warning);
@@ -330,7 +330,7 @@ namespace LanrimexCopyTool
 						{
 							MessageBox.Show("セットされたCD-ROMは「Lanrimex" + App.sNendo + " Ver2」です。" + Environment.NewLine +
 											"このCD-ROMのデータをコピーする権限がありません。" + Environment.NewLine +
-											string.Format("Lanrimex20{0} のインストールを先に行ってください。", 18) + Environment.NewLine +
+											string.Format("Lanrimex20{0} のインストールを先に行ってください。", App.SearchYearEnd) + Environment.NewLine +
 											"インストールを行った方がこのツールをご利用できます。",
 								"Xamコピーツール", MessageBoxButton.OK, MessageBoxImage.Warning);
 							return;
@@ -382,7 +382,7 @@ namespace LanrimexCopyTool
 						{
 							MessageBox.Show("セットされたCD-ROMは「Lanrimex" + App.sNendo + " " + App.sKamoku + "」です。" + Environment.NewLine +
 											"このCD-ROMのデータをコピーする権限がありません。" + Environment.NewLine +
-											string.Format("Lanrimex20{0} {1} のインストールを先に行ってください。", 18, App.sKamoku) + Environment.NewLine +
+											string.Format("Lanrimex20{0} {1} のインストールを先に行ってください。", App.SearchYearEnd, App.sKamoku) + Environment.NewLine +
 											"インストールを行った方がこのツールをご利用できます。",
 								"Xamコピーツール", MessageBoxButton.OK, MessageBoxImage.Warning);
 							return;
@@ -432,8 +432,8 @@ namespace LanrimexCopyTool
 														"インストール終了後、次の手順で問題データをインストールしてください。" + Environment.NewLine +
 														Environment.NewLine +
 														"【手順】" + Environment.NewLine +
-														string.Format("Lanrimex20{0}を起動し、「ツール」→「オプション」から、「問題データのインストール」を実行後、", 18) + Environment.NewLine +
-														string.Format("Lanrimex20{0}Ver1.0→2.0の順でCD-ROMを挿入し問題データをコピーしてください。", 18) + Environment.NewLine +
+														string.Format("Lanrimex20{0}を起動し、「ツール」→「オプション」から、「問題データのインストール」を実行後、", App.SearchYearEnd) + Environment.NewLine +
+														string.Format("Lanrimex20{0}Ver1.0→2.0の順でCD-ROMを挿入し問題データをコピーしてください。", App.SearchYearEnd) + Environment.NewLine +
 														"詳しくはVer2.0CD-ROM挿入時に自動起動する画面でご確認ください。",
 											"問題データがハードディスクにインストールされていません", MessageBoxButton.OK, MessageBoxImage.Warning);
 										return;
@@ -454,7 +454,7 @@ namespace LanrimexCopyTool
 									case 1:
 										break;
 									case 0:
-										MessageBox.Show(string.Format("先にXam20{0}Ver1.0問題データをインストールしてください", 18), "Xamコピーツール", MessageBoxButton.OK, MessageBoxImage.Warning);
+										MessageBox.Show(string.Format("先にXam20{0}Ver1.0問題データをインストールしてください", App.SearchYearEnd), "Xamコピーツール", MessageBoxButton.OK, MessageBoxImage.Warning);
 										return;
 									case 2:
 										if (MessageBoxResult.Yes == MessageBox.Show("すでにこのCDの問題データはインストールされています。上書きしますか？", "Xamコピーツール", MessageBoxButton.YesNo, MessageBoxImage.Question))
@@ -616,7 +616,7 @@ namespace LanrimexCopyTool
 					{
 						using (var regKey2 = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32))
 						{
-							using (var regKey = regKey2.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + 18.ToString("D2") + @"\" + App.sKamokuCdName, RegistryKeyPermissionCheck.ReadWriteSubTree))
+							using (var regKey = regKey2.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + App.SearchYearEnd.ToString("D2") + @"\" + App.sKamokuCdName, RegistryKeyPermissionCheck.ReadWriteSubTree))
 							{
 								// The value name carries the disc year minus 2000, in two digits;
 								// for example, 2005 gives "DataDir05".
@@ -625,13 +625,13 @@ namespace LanrimexCopyTool
 								{
 									// The disc version is written as the status after a copy.
 									// IsExistCopydata reads this back for 2018 discs.
-									regKey.SetValue("CopyStatus" + 18.ToString("D2"), App.nCDVer.ToString());
+									regKey.SetValue("CopyStatus" + App.SearchYearEnd.ToString("D2"), App.nCDVer.ToString());
 								}
 							}
 						}
 						using (var regKey = RegistryKey.OpenBaseKey(RegistryHive.CurrentUser, RegistryView.Registry32))
 						{
-							using (var key = regKey.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + 18.ToString("D2") + @"\" + App.sKamokuCdName, RegistryKeyPermissionCheck.ReadWriteSubTree))
+							using (var key = regKey.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + App.SearchYearEnd.ToString("D2") + @"\" + App.sKamokuCdName, RegistryKeyPermissionCheck.ReadWriteSubTree))
 							{
 								key.SetValue("Select" + (int.Parse(App.sNendo) - 2000).ToString("D2"), "true");
 							}
@@ -642,18 +642,18 @@ namespace LanrimexCopyTool
 						{
 							using (var regKey2 = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32))
 							{
-								using (var regKey = regKey2.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + 18.ToString("D2") + @"\General", RegistryKeyPermissionCheck.ReadWriteSubTree))
+								using (var regKey = regKey2.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + App.SearchYearEnd.ToString("D2") + @"\General", RegistryKeyPermissionCheck.ReadWriteSubTree))
 								{
 									regKey.SetValue("DataDir" + (int.Parse(App.sNendo) - 2000).ToString("D2"), App.sDstPath);
 									if (int.Parse(App.sNendo) == 2018)
 									{
-										regKey.SetValue("CopyStatus" + 18.ToString("D2"), App.nCDVer.ToString());
+										regKey.SetValue("CopyStatus" + App.SearchYearEnd.ToString("D2"), App.nCDVer.ToString());
 									}
 								}
 							}
 							using (var regKey = RegistryKey.OpenBaseKey(RegistryHive.CurrentUser, RegistryView.Registry32))
 							{
-								using (var key = regKey.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + 18.ToString("D2") + @"\General", RegistryKeyPermissionCheck.ReadWriteSubTree))
+								using (var key = regKey.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + App.SearchYearEnd.ToString("D2") + @"\General", RegistryKeyPermissionCheck.ReadWriteSubTree))
 								{
 									key.SetValue("Select" + (int.Parse(App.sNendo) - 2000).ToString("D2"), "true");
 								}
@@ -689,11 +689,11 @@ namespace LanrimexCopyTool
 				{
 					using (var regKey2 = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32))
 					{
-						using (var regKey = regKey2.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + 18.ToString("D2") + @"\" + App.sKamokuCdName))
+						using (var regKey = regKey2.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + App.SearchYearEnd.ToString("D2") + @"\" + App.sKamokuCdName))
 						{
 							// For 2018 the result comes from the stored CopyStatus string, "0",
 							// "1" or "2", and not from the files. A missing value reads as "0".
-							nRet = int.Parse(regKey.GetValue("CopyStatus" + 18.ToString("D2"), "0").ToString());
+							nRet = int.Parse(regKey.GetValue("CopyStatus" + App.SearchYearEnd.ToString("D2"), "0").ToString());
 						}
 						regKey2.Close();
 					}
@@ -702,7 +702,7 @@ namespace LanrimexCopyTool
 				{
 					using (var regKey2 = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32))
 					{
-						using (var regKey = regKey2.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + 18.ToString("D2") + @"\" + App.sKamokuCdName))
+						using (var regKey = regKey2.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + App.SearchYearEnd.ToString("D2") + @"\" + App.sKamokuCdName))
 						{
 							sDir = regKey.GetValue("DataDir" + (int.Parse(App.sNendo) - 2000).ToString("D2"), "").ToString();
 							regKey.Close();
@@ -980,7 +980,7 @@ namespace LanrimexCopyTool
 					{
 						using (var regKey2 = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32))
 						{
-							using (var regKey = regKey2.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + 18.ToString("D2") + @"\" + App.sKamokuCdName, RegistryKeyPermissionCheck.ReadWriteSubTree))
+							using (var regKey = regKey2.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + App.SearchYearEnd.ToString("D2") + @"\" + App.sKamokuCdName, RegistryKeyPermissionCheck.ReadWriteSubTree))
 							{
 								regKey.SetValue("DataDir" + (int.Parse(App.sNendo) - 2000).ToString("D2"), App.sDstPath);
 							}
@@ -989,7 +989,7 @@ namespace LanrimexCopyTool
 						{
 							using (var regKey2 = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32))
 							{
-								using (var regKey = regKey2.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + 18.ToString("D2") + @"\General", RegistryKeyPermissionCheck.ReadWriteSubTree))
+								using (var regKey = regKey2.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + App.SearchYearEnd.ToString("D2") + @"\General", RegistryKeyPermissionCheck.ReadWriteSubTree))
 								{
 									regKey.SetValue("DataDir" + (int.Parse(App.sNendo) - 2000).ToString("D2"), App.sDstPath);
 								}
@@ -1135,20 +1135,20 @@ namespace LanrimexCopyTool
 					{
 						using (var regKey2 = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32))
 						{
-							using (var regKey = regKey2.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + 18.ToString("D2") + @"\" + App.sKamokuCdName, RegistryKeyPermissionCheck.ReadWriteSubTree))
+							using (var regKey = regKey2.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + App.SearchYearEnd.ToString("D2") + @"\" + App.sKamokuCdName, RegistryKeyPermissionCheck.ReadWriteSubTree))
 							{
 								// DeleteValue throws if the value does not exist. The catch then
 								// shows the registry error and ends the loop.
 								regKey.DeleteValue("DataDir" + (int.Parse(App.sNendo) - 2000).ToString("D2"));
 								if (int.Parse(App.sNendo) == 2018)
 								{
-									regKey.SetValue("CopyStatus" + 18.ToString("D2"), "0");
+									regKey.SetValue("CopyStatus" + App.SearchYearEnd.ToString("D2"), "0");
 								}
 							}
 						}
 						using (var regKey2 = RegistryKey.OpenBaseKey(RegistryHive.CurrentUser, RegistryView.Registry32))
 						{
-							using (var regKey = regKey2.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + 18.ToString("D2") + @"\" + App.sKamokuCdName, RegistryKeyPermissionCheck.ReadWriteSubTree))
+							using (var regKey = regKey2.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + App.SearchYearEnd.ToString("D2") + @"\" + App.sKamokuCdName, RegistryKeyPermissionCheck.ReadWriteSubTree))
 							{
 								// The per-user "Select" flag is cleared after a delete, just as it
 								// is set to "true" after a copy.
@@ -1159,18 +1159,18 @@ namespace LanrimexCopyTool
 						{
 							using (var regKey2 = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32))
 							{
-								using (var regKey = regKey2.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + 18.ToString("D2") + @"\General", RegistryKeyPermissionCheck.ReadWriteSubTree))
+								using (var regKey = regKey2.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + App.SearchYearEnd.ToString("D2") + @"\General", RegistryKeyPermissionCheck.ReadWriteSubTree))
 								{
 									regKey.DeleteValue("DataDir" + (int.Parse(App.sNendo) - 2000).ToString("D2"));
 									if (int.Parse(App.sNendo) == 2018)
 									{
-										regKey.SetValue("CopyStatus" + 18.ToString("D2"), "0");
+										regKey.SetValue("CopyStatus" + App.SearchYearEnd.ToString("D2"), "0");
 									}
 								}
 							}
 							using (var regKey2 = RegistryKey.OpenBaseKey(RegistryHive.CurrentUser, RegistryView.Registry32))
 							{
-								using (var regKey = regKey2.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + 18.ToString("D2") + @"\General", RegistryKeyPermissionCheck.ReadWriteSubTree))
+								using (var regKey = regKey2.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + App.SearchYearEnd.ToString("D2") + @"\General", RegistryKeyPermissionCheck.ReadWriteSubTree))
 								{
 									regKey.SetValue("Select" + (int.Parse(App.sNendo) - 2000).ToString("D2"), "false");
 								}

@@ -120,9 +120,9 @@ namespace LanrimexCopyTool
                         // variants _E, _W or _S is accepted.
                         if (App.bIsLanrimexInstall)
                         {
-                            if (App.sReqCDVolume.Equals("LANRIMEX" + 18.ToString("D2") + "E"))
+                            if (App.sReqCDVolume.Equals("LANRIMEX" + App.SearchYearEnd.ToString("D2") + "E"))
                             {
-                                if (!sVolume.Equals("LANRIMEX" + 18.ToString("D2") + "E_E") && !sVolume.Equals("LANRIMEX" + 18.ToString("D2") + "E_W") && !sVolume.Equals("LANRIMEX" + 18.ToString("D2") + "E_S"))
+                                if (!sVolume.Equals("LANRIMEX" + App.SearchYearEnd.ToString("D2") + "E_E") && !sVolume.Equals("LANRIMEX" + App.SearchYearEnd.ToString("D2") + "E_W") && !sVolume.Equals("LANRIMEX" + App.SearchYearEnd.ToString("D2") + "E_S"))
                                 {
                                     bRetry = true;
                                     break;
@@ -171,7 +171,7 @@ namespace LanrimexCopyTool
                         // layout (nCDVer 2). For example LANRIMEX12E_200 gives year 2012 and subject
                         // English. Character 12 is '2' here, so the English sub-switch always takes
                         // its default branch. A non-numeric year position makes int.Parse throw.
-                        if (sLabel.Substring(0, 8).Equals("LANRIMEX") && int.Parse(sLabel.Substring(8, 2)) >= 6 && int.Parse(sLabel.Substring(8, 2)) <= 18 && sLabel.Substring(11).Equals("_200"))
+                        if (sLabel.Substring(0, 8).Equals("LANRIMEX") && int.Parse(sLabel.Substring(8, 2)) >= 6 && int.Parse(sLabel.Substring(8, 2)) <= App.SearchYearEnd && sLabel.Substring(11).Equals("_200"))
                         {
                             // An unlisted subject letter falls through without returning, and the
                             // drive is then treated as an unrecognised disc.
@@ -282,9 +282,9 @@ namespace LanrimexCopyTool
                                 return true;
                             }
                         }
-                        else if (sLabel.Substring(0, 8).Equals("LANRIMEX") && int.Parse(sLabel.Substring(8, 2)) >= 6 && int.Parse(sLabel.Substring(8, 2)) <= 18 && sLabel.Substring(11, 1).Equals("_") &&
+                        else if (sLabel.Substring(0, 8).Equals("LANRIMEX") && int.Parse(sLabel.Substring(8, 2)) >= 6 && int.Parse(sLabel.Substring(8, 2)) <= App.SearchYearEnd && sLabel.Substring(11, 1).Equals("_") &&
                         (((!sLabel.Substring(10, 1).Equals("E") && sLabel.Substring(12, 1).Equals("S"))) ||
-                        (sLabel.Substring(10, 1).Equals("E") && ((("EWS".IndexOf(sLabel.Substring(12, 1)) > -1) && (11 <= int.Parse(sLabel.Substring(8, 2)) && int.Parse(sLabel.Substring(8, 2)) <= 18)) ||
+                        (sLabel.Substring(10, 1).Equals("E") && ((("EWS".IndexOf(sLabel.Substring(12, 1)) > -1) && (11 <= int.Parse(sLabel.Substring(8, 2)) && int.Parse(sLabel.Substring(8, 2)) <= App.SearchYearEnd)) ||
                         (("EW".IndexOf(sLabel.Substring(12, 1)) > -1) && (7 <= int.Parse(sLabel.Substring(8, 2)) && int.Parse(sLabel.Substring(8, 2)) <= 10)) ||
                         (("S".IndexOf(sLabel.Substring(12, 1)) > -1) && (6 == int.Parse(sLabel.Substring(8, 2))))))))
                         {
@@ -499,7 +499,7 @@ namespace LanrimexCopyTool
                     bBusy = false;
                     if (App.bIsLanrimexInstall)
                     {
-                        MessageBox.Show("Lanrimex20" + 18.ToString("D2") + "のディスクがセットされているか確認してください。", "Xamコピーツール", MessageBoxButton.OK, MessageBoxImage.Warning);
+                        MessageBox.Show("Lanrimex20" + App.SearchYearEnd.ToString("D2") + "のディスクがセットされているか確認してください。", "Xamコピーツール", MessageBoxButton.OK, MessageBoxImage.Warning);
                     }
                     else
                     {
