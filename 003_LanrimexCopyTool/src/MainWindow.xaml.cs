@@ -394,7 +394,7 @@ namespace LanrimexCopyTool
 					// overwriting. Ver2 requires the earlier data (status 1) and asks when status
 					// is 2. Other Ver2 discs require Ver1 data. All other discs ask before
 					// overwriting.
-					if (int.Parse(App.sNendo) == 2018)
+					if (int.Parse(App.sNendo) == App.iNendoMax)
 					{
 						if (1 == App.nCDVer)
 						{
@@ -621,7 +621,7 @@ namespace LanrimexCopyTool
 								// The value name carries the disc year minus 2000, in two digits;
 								// for example, 2005 gives "DataDir05".
 								regKey.SetValue("DataDir" + (int.Parse(App.sNendo) - 2000).ToString("D2"), App.sDstPath);
-								if (int.Parse(App.sNendo) == 2018)
+								if (int.Parse(App.sNendo) == App.iNendoMax)
 								{
 									// The disc version is written as the status after a copy.
 									// IsExistCopydata reads this back for 2018 discs.
@@ -645,7 +645,7 @@ namespace LanrimexCopyTool
 								using (var regKey = regKey2.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + App.SearchYearEnd.ToString("D2") + @"\General", RegistryKeyPermissionCheck.ReadWriteSubTree))
 								{
 									regKey.SetValue("DataDir" + (int.Parse(App.sNendo) - 2000).ToString("D2"), App.sDstPath);
-									if (int.Parse(App.sNendo) == 2018)
+									if (int.Parse(App.sNendo) == App.iNendoMax)
 									{
 										regKey.SetValue("CopyStatus" + App.SearchYearEnd.ToString("D2"), App.nCDVer.ToString());
 									}
@@ -685,7 +685,7 @@ namespace LanrimexCopyTool
 			string sCDKey = "";
 			try
 			{
-				if (int.Parse(App.sNendo) == 2018)
+				if (int.Parse(App.sNendo) == App.iNendoMax)
 				{
 					using (var regKey2 = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32))
 					{
@@ -712,7 +712,7 @@ namespace LanrimexCopyTool
 					// such as "C:\", is treated as having no data.
 					if (3 <= sDir.Length)
 					{
-						if ((2000 <= int.Parse(App.sNendo) && int.Parse(App.sNendo) <= 2018))
+						if ((2000 <= int.Parse(App.sNendo) && int.Parse(App.sNendo) <= App.iNendoMax))
 						{
 							// The letter is picked by year offset into the string, then "000" is
 							// appended. For example, 2003 gives offset 3, "D", and the key "D000".
@@ -1140,7 +1140,7 @@ namespace LanrimexCopyTool
 								// DeleteValue throws if the value does not exist. The catch then
 								// shows the registry error and ends the loop.
 								regKey.DeleteValue("DataDir" + (int.Parse(App.sNendo) - 2000).ToString("D2"));
-								if (int.Parse(App.sNendo) == 2018)
+								if (int.Parse(App.sNendo) == App.iNendoMax)
 								{
 									regKey.SetValue("CopyStatus" + App.SearchYearEnd.ToString("D2"), "0");
 								}
@@ -1162,7 +1162,7 @@ namespace LanrimexCopyTool
 								using (var regKey = regKey2.OpenSubKey(@"SOFTWARE\LANRILOR\Lanrimex20" + App.SearchYearEnd.ToString("D2") + @"\General", RegistryKeyPermissionCheck.ReadWriteSubTree))
 								{
 									regKey.DeleteValue("DataDir" + (int.Parse(App.sNendo) - 2000).ToString("D2"));
-									if (int.Parse(App.sNendo) == 2018)
+									if (int.Parse(App.sNendo) == App.iNendoMax)
 									{
 										regKey.SetValue("CopyStatus" + App.SearchYearEnd.ToString("D2"), "0");
 									}
