@@ -46,15 +46,15 @@ namespace caclssdr
                     pCacls.Close();
                 }
 
-                ProcessStartInfo acls = new ProcessStartInfo();
-                acls.FileName = "attrib.exe";
-                acls.Arguments = "-R *.* /S /D";
-                acls.WindowStyle = ProcessWindowStyle.Normal;
+                ProcessStartInfo attrib = new ProcessStartInfo();
+                attrib.FileName = "attrib.exe";
+                attrib.Arguments = "-R *.* /S /D";
+                attrib.WindowStyle = ProcessWindowStyle.Normal;
 
-                using (Process pAcls = Process.Start(acls))
+                using (Process pAttrib = Process.Start(attrib))
                 {
-                    pAcls.WaitForExit();
-                    pAcls.Close();
+                    pAttrib.WaitForExit();
+                    pAttrib.Close();
                 }
             }
             catch
