@@ -32,13 +32,13 @@ namespace LanrimexCopyTool
             lstStoredData.Items.Clear();
             // Opens the 32-bit view of HKLM, so a 64-bit process reads the same keys as a 32-bit
             // one under WOW6432Node.
-            using (Microsoft.Win32.RegistryKey env = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry32))
+            using (Microsoft.Win32.RegistryKey hklm = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry32))
             {
                 // Only subjects the user administers are listed; a missing subject key is skipped
                 // without error.
                 if (App.bAdminBiology == true)
                 {
-                    Microsoft.Win32.RegistryKey myKey = env.OpenSubKey(sSubKey + "\\Biology");
+                    Microsoft.Win32.RegistryKey myKey = hklm.OpenSubKey(sSubKey + "\\Biology");
                     if (myKey != null)
                     {
                         // Probes every year from 2000 through App.iNendoMax inclusive; value names
@@ -64,7 +64,7 @@ namespace LanrimexCopyTool
                 }
                 if (App.bAdminChemistry == true)
                 {
-                    Microsoft.Win32.RegistryKey myKey = env.OpenSubKey(sSubKey + "\\Chemistry");
+                    Microsoft.Win32.RegistryKey myKey = hklm.OpenSubKey(sSubKey + "\\Chemistry");
                     if (myKey != null)
                     {
                         for (int i = 0; i <= (App.iNendoMax - 2000); i++)
@@ -81,7 +81,7 @@ namespace LanrimexCopyTool
                 }
                 if (App.bAdminEnglish == true)
                 {
-                    Microsoft.Win32.RegistryKey myKey = env.OpenSubKey(sSubKey + "\\English");
+                    Microsoft.Win32.RegistryKey myKey = hklm.OpenSubKey(sSubKey + "\\English");
                     if (myKey != null)
                     {
                         for (int i = 0; i <= (App.iNendoMax - 2000); i++)
@@ -98,7 +98,7 @@ namespace LanrimexCopyTool
                 }
                 if (App.bAdminGeography == true)
                 {
-                    Microsoft.Win32.RegistryKey myKey = env.OpenSubKey(sSubKey + "\\Geography");
+                    Microsoft.Win32.RegistryKey myKey = hklm.OpenSubKey(sSubKey + "\\Geography");
                     if (myKey != null)
                     {
                         for (int i = 0; i <= (App.iNendoMax - 2000); i++)
@@ -115,7 +115,7 @@ namespace LanrimexCopyTool
                 }
                 if (App.bAdminHistory == true)
                 {
-                    Microsoft.Win32.RegistryKey myKey = env.OpenSubKey(sSubKey + "\\History");
+                    Microsoft.Win32.RegistryKey myKey = hklm.OpenSubKey(sSubKey + "\\History");
                     if (myKey != null)
                     {
                         for (int i = 0; i <= (App.iNendoMax - 2000); i++)
@@ -132,7 +132,7 @@ namespace LanrimexCopyTool
                 }
                 if (App.bAdminJapanese == true)
                 {
-                    Microsoft.Win32.RegistryKey myKey = env.OpenSubKey(sSubKey + "\\Japanese");
+                    Microsoft.Win32.RegistryKey myKey = hklm.OpenSubKey(sSubKey + "\\Japanese");
                     if (myKey != null)
                     {
                         for (int i = 0; i <= (App.iNendoMax - 2000); i++)
@@ -149,7 +149,7 @@ namespace LanrimexCopyTool
                 }
                 if (App.bAdminMathematics == true)
                 {
-                    Microsoft.Win32.RegistryKey myKey = env.OpenSubKey(sSubKey + "\\Mathematics");
+                    Microsoft.Win32.RegistryKey myKey = hklm.OpenSubKey(sSubKey + "\\Mathematics");
                     if (myKey != null)
                     {
                         for (int i = 0; i <= (App.iNendoMax - 2000); i++)
@@ -166,7 +166,7 @@ namespace LanrimexCopyTool
                 }
                 if (App.bAdminPhysics == true)
                 {
-                    Microsoft.Win32.RegistryKey myKey = env.OpenSubKey(sSubKey + "\\Physics");
+                    Microsoft.Win32.RegistryKey myKey = hklm.OpenSubKey(sSubKey + "\\Physics");
                     if (myKey != null)
                     {
                         for (int i = 0; i <= (App.iNendoMax - 2000); i++)
@@ -183,7 +183,7 @@ namespace LanrimexCopyTool
                 }
                 if (App.bAdminciVics == true)
                 {
-                    Microsoft.Win32.RegistryKey myKey = env.OpenSubKey(sSubKey + "\\ciVics");
+                    Microsoft.Win32.RegistryKey myKey = hklm.OpenSubKey(sSubKey + "\\ciVics");
                     if (myKey != null)
                     {
                         for (int i = 0; i <= (App.iNendoMax - 2000); i++)
@@ -200,7 +200,7 @@ namespace LanrimexCopyTool
                 }
                 if (App.bAdminWorldHistory == true)
                 {
-                    Microsoft.Win32.RegistryKey myKey = env.OpenSubKey(sSubKey + "\\WorldHistory");
+                    Microsoft.Win32.RegistryKey myKey = hklm.OpenSubKey(sSubKey + "\\WorldHistory");
                     if (myKey != null)
                     {
                         for (int i = 0; i <= (App.iNendoMax - 2000); i++)
@@ -217,7 +217,7 @@ namespace LanrimexCopyTool
                 }
                 if (App.bAdminEarth == true)
                 {
-                    Microsoft.Win32.RegistryKey myKey = env.OpenSubKey(sSubKey + "\\Earth");
+                    Microsoft.Win32.RegistryKey myKey = hklm.OpenSubKey(sSubKey + "\\Earth");
                     if (myKey != null)
                     {
                         for (int i = 0; i <= (App.iNendoMax - 2000); i++)
@@ -232,7 +232,7 @@ namespace LanrimexCopyTool
                         myKey.Close();
                     }
                 }
-                env.Close();
+                hklm.Close();
             }
             // Nothing listable: warn and close at once, leaving IsCancel true so the caller treats
             // it as cancelled.
@@ -349,10 +349,10 @@ namespace LanrimexCopyTool
 
             try
             {
-                using (Microsoft.Win32.RegistryKey env = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry32))
+                using (Microsoft.Win32.RegistryKey hklm = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry32))
                 {
                     // Same key layout as the constructor, now for the single selected subject.
-                    Microsoft.Win32.RegistryKey key = env.OpenSubKey("SOFTWARE\\LANRILOR\\Lanrimex20" + (App.iNendoMax - 2000).ToString("D2") + "\\" + App.sKamokuCdName, Microsoft.Win32.RegistryKeyPermissionCheck.Default);
+                    Microsoft.Win32.RegistryKey key = hklm.OpenSubKey("SOFTWARE\\LANRILOR\\Lanrimex20" + (App.iNendoMax - 2000).ToString("D2") + "\\" + App.sKamokuCdName, Microsoft.Win32.RegistryKeyPermissionCheck.Default);
 
                     // The year is turned back into the two-digit value name, e.g. "2021" gives
                     // "DataDir21".
@@ -360,7 +360,7 @@ namespace LanrimexCopyTool
 
                     key.Close();
 
-                    env.Close();
+                    hklm.Close();
                 }
             }
             catch

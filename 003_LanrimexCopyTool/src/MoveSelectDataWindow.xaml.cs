@@ -31,12 +31,12 @@ namespace LanrimexCopyTool
 
             lstStoredData.Items.Clear();
             // Reads the 32-bit registry view of HKLM regardless of the process bitness.
-            using (Microsoft.Win32.RegistryKey env = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry32))
+            using (Microsoft.Win32.RegistryKey hklm = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry32))
             {
                 // Only administered subjects are listed; a missing subject key is skipped.
                 if (App.bAdminBiology == true)
                 {
-                    Microsoft.Win32.RegistryKey myKey = env.OpenSubKey(sSubKey + "\\Biology");
+                    Microsoft.Win32.RegistryKey myKey = hklm.OpenSubKey(sSubKey + "\\Biology");
                     if (myKey != null)
                     {
                         // Probes years 2000 through App.iNendoMax inclusive with two-digit value
@@ -58,7 +58,7 @@ namespace LanrimexCopyTool
                 }
                 if (App.bAdminChemistry == true)
                 {
-                    Microsoft.Win32.RegistryKey myKey = env.OpenSubKey(sSubKey + "\\Chemistry");
+                    Microsoft.Win32.RegistryKey myKey = hklm.OpenSubKey(sSubKey + "\\Chemistry");
                     if (myKey != null)
                     {
                         for (int i = 0; i <= (App.iNendoMax - 2000); i++)
@@ -75,7 +75,7 @@ namespace LanrimexCopyTool
                 }
                 if (App.bAdminEnglish == true)
                 {
-                    Microsoft.Win32.RegistryKey myKey = env.OpenSubKey(sSubKey + "\\English");
+                    Microsoft.Win32.RegistryKey myKey = hklm.OpenSubKey(sSubKey + "\\English");
                     if (myKey != null)
                     {
                         for (int i = 0; i <= (App.iNendoMax - 2000); i++)
@@ -92,7 +92,7 @@ namespace LanrimexCopyTool
                 }
                 if (App.bAdminGeography == true)
                 {
-                    Microsoft.Win32.RegistryKey myKey = env.OpenSubKey(sSubKey + "\\Geography");
+                    Microsoft.Win32.RegistryKey myKey = hklm.OpenSubKey(sSubKey + "\\Geography");
                     if (myKey != null)
                     {
                         for (int i = 0; i <= (App.iNendoMax - 2000); i++)
@@ -109,7 +109,7 @@ namespace LanrimexCopyTool
                 }
                 if (App.bAdminHistory == true)
                 {
-                    Microsoft.Win32.RegistryKey myKey = env.OpenSubKey(sSubKey + "\\History");
+                    Microsoft.Win32.RegistryKey myKey = hklm.OpenSubKey(sSubKey + "\\History");
                     if (myKey != null)
                     {
                         for (int i = 0; i <= (App.iNendoMax - 2000); i++)
@@ -126,7 +126,7 @@ namespace LanrimexCopyTool
                 }
                 if (App.bAdminJapanese == true)
                 {
-                    Microsoft.Win32.RegistryKey myKey = env.OpenSubKey(sSubKey + "\\Japanese");
+                    Microsoft.Win32.RegistryKey myKey = hklm.OpenSubKey(sSubKey + "\\Japanese");
                     if (myKey != null)
                     {
                         for (int i = 0; i <= (App.iNendoMax - 2000); i++)
@@ -143,7 +143,7 @@ namespace LanrimexCopyTool
                 }
                 if (App.bAdminMathematics == true)
                 {
-                    Microsoft.Win32.RegistryKey myKey = env.OpenSubKey(sSubKey + "\\Mathematics");
+                    Microsoft.Win32.RegistryKey myKey = hklm.OpenSubKey(sSubKey + "\\Mathematics");
                     if (myKey != null)
                     {
                         for (int i = 0; i <= (App.iNendoMax - 2000); i++)
@@ -160,7 +160,7 @@ namespace LanrimexCopyTool
                 }
                 if (App.bAdminPhysics == true)
                 {
-                    Microsoft.Win32.RegistryKey myKey = env.OpenSubKey(sSubKey + "\\Physics");
+                    Microsoft.Win32.RegistryKey myKey = hklm.OpenSubKey(sSubKey + "\\Physics");
                     if (myKey != null)
                     {
                         for (int i = 0; i <= (App.iNendoMax - 2000); i++)
@@ -177,7 +177,7 @@ namespace LanrimexCopyTool
                 }
                 if (App.bAdminciVics == true)
                 {
-                    Microsoft.Win32.RegistryKey myKey = env.OpenSubKey(sSubKey + "\\ciVics");
+                    Microsoft.Win32.RegistryKey myKey = hklm.OpenSubKey(sSubKey + "\\ciVics");
                     if (myKey != null)
                     {
                         for (int i = 0; i <= (App.iNendoMax - 2000); i++)
@@ -194,7 +194,7 @@ namespace LanrimexCopyTool
                 }
                 if (App.bAdminWorldHistory == true)
                 {
-                    Microsoft.Win32.RegistryKey myKey = env.OpenSubKey(sSubKey + "\\WorldHistory");
+                    Microsoft.Win32.RegistryKey myKey = hklm.OpenSubKey(sSubKey + "\\WorldHistory");
                     if (myKey != null)
                     {
                         for (int i = 0; i <= (App.iNendoMax - 2000); i++)
@@ -211,7 +211,7 @@ namespace LanrimexCopyTool
                 }
                 if (App.bAdminEarth == true)
                 {
-                    Microsoft.Win32.RegistryKey myKey = env.OpenSubKey(sSubKey + "\\Earth");
+                    Microsoft.Win32.RegistryKey myKey = hklm.OpenSubKey(sSubKey + "\\Earth");
                     if (myKey != null)
                     {
                         for (int i = 0; i <= (App.iNendoMax - 2000); i++)
@@ -226,7 +226,7 @@ namespace LanrimexCopyTool
                         myKey.Close();
                     }
                 }
-                env.Close();
+                hklm.Close();
             }
             // Nothing listable: warn and close immediately with IsCancel still true.
             if (bFlg == false)
