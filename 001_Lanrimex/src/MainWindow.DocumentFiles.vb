@@ -174,7 +174,7 @@ Partial Public Class MainWindow
                         End If
                         'ブックマークへ移動
                         If sBM <> "" Then
-                            .Selection.GoTo(-1, , , sBM)
+                            .Selection.GoTo(wdGoToBookmark, , , sBM)
                         End If
                     Catch ex As Exception
                     Finally

@@ -7,7 +7,7 @@ Partial Public Class MainWindow
     Private Function OpenWpFile_A(sDaimonNo As String, nYear As Integer, bExistCheck As Boolean,
                                   Optional bJumpAns As Boolean = False) As Boolean
 
-        Dim nMaxPageCount As Integer, sArea As String = ""
+        Dim nDaimonID As Integer, sFileNo As String = ""
 
         Dim sFilePath As String, sResult As String
         Dim sDocApp As String = "", sDocExt As String = ""
@@ -19,7 +19,7 @@ Partial Public Class MainWindow
         Try
 
             '製品番号からファイル番号とページ数を取得
-            sResult = GetFileNo(sDaimonNo, sArea, nMaxPageCount)
+            sResult = GetFileNo(sDaimonNo, sFileNo, nDaimonID)
             ' A non-empty result is an error message from GetFileNo, and the function stops
             ' without building a path.
             If sResult <> "" Then
@@ -34,7 +34,7 @@ Partial Public Class MainWindow
             End If
 
             'ファイルパスを設定
-            sFilePath = System.IO.Path.Combine(LanrimexCommonSettings.Instance.dataDir(nYear - 2000), sDocApp, sArea.Substring(0, 4), sArea & IIf(2010 <= nYear And bJumpAns = True, "a", "") & sDocExt)
+            sFilePath = System.IO.Path.Combine(LanrimexCommonSettings.Instance.dataDir(nYear - 2000), sDocApp, sFileNo.Substring(0, 4), sFileNo & IIf(2010 <= nYear And bJumpAns = True, "a", "") & sDocExt)
 
             'ファイルがない場合
             If System.IO.File.Exists(sFilePath) = False Then
@@ -70,7 +70,7 @@ Partial Public Class MainWindow
                 ' above, so a jump is only needed for earlier years.
                 If bJumpAns = True AndAlso 2010 > nYear Then 'Wordで解答にジャンプする場合
                     If 2004 <= nYear Then
-                        objApp.Selection.GoTo(-1, , , "【解答】")
+                        objApp.Selection.GoTo(wdGoToBookmark, , , "【解答】")
                     Else
                         Dim sBookmark As String = ""
                         Try
@@ -82,7 +82,7 @@ Partial Public Class MainWindow
                             Else
                                 sBookmark = BOOKMARK_ANS(Right(sDaimonNo, 1) - 1)
                             End If
-                            objApp.Selection.GoTo(-1, , , sBookmark)
+                            objApp.Selection.GoTo(wdGoToBookmark, , , sBookmark)
                         Catch ex As Exception
                         End Try
                     End If
@@ -198,18 +198,18 @@ Partial Public Class MainWindow
                 objApp.Selection.InsertAfter(sInfo)
                 For Each sFile As String In lstFiles
                     objApp.Documents.Open(sFile, , True)
-                    objApp.Selection.HomeKey(6)
+                    objApp.Selection.HomeKey(wdStory)
                     Dim nStart As Integer = objApp.Selection.Start
-                    objApp.Selection.EndKey(6)
+                    objApp.Selection.EndKey(wdStory)
                     objApp.Selection.SetRange(nStart, objApp.Selection.Start)
                     objApp.Selection.Copy()
                     objApp.ActiveWindow.Close()
-                    objApp.Selection.EndKey(6)
+                    objApp.Selection.EndKey(wdStory)
                     objApp.Selection.Collapse(0)
                     objApp.Selection.InsertAfter(vbCrLf)
                     objApp.Selection.Paste()
                 Next
-                objApp.Selection.HomeKey(6)
+                objApp.Selection.HomeKey(wdStory)
                 objApp.Visible = True
                 objApp.Activate()
                 objApp = Nothing

@@ -29,7 +29,7 @@ Partial Public Class MainWindow
         Dim nStart As Integer
         Dim nEnd As Integer
         Dim appOffice As Object = Nothing
-        Dim ErrPosition As String
+        Dim sErrMsg As String
 
         Dim oTemplateDoc As Object
 
@@ -54,9 +54,9 @@ Partial Public Class MainWindow
             ' A non-empty return is error text, shown as it is. sDaimonFileName needs at least
             ' four characters; its first four name the subfolder. The data folder is indexed by
             ' year minus 2000, e.g. 2015 uses dataDir(15).
-            ErrPosition = mdlCommon2.GetFileNo(sDaimonNo, sDaimonFileName, nDaimonID)
-            If ErrPosition <> "" Then
-                MessageBox.Show(ErrPosition, "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
+            sErrMsg = mdlCommon2.GetFileNo(sDaimonNo, sDaimonFileName, nDaimonID)
+            If sErrMsg <> "" Then
+                MessageBox.Show(sErrMsg, "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
                 Exit Function
             End If
 
@@ -103,10 +103,10 @@ Partial Public Class MainWindow
 
                         '問題エリアをコピー
                         Try
-                            ' -1 is wdGoToBookmark. Bookmark nDaimonID-1 starts this question and
+                            ' Bookmark nDaimonID-1 starts this question and
                             ' bookmark nDaimonID starts the next one, so the copied range runs
                             ' from one to the other.
-                            oTemplateDoc.Selection.Goto(-1, , , mdlCommon.BOOKMARK_DOC(nDaimonID - 1))
+                            oTemplateDoc.Selection.Goto(wdGoToBookmark, , , mdlCommon.BOOKMARK_DOC(nDaimonID - 1))
                         Catch ex As Exception
                             oTemplateDoc.ActiveWindow.Close()
                             appOffice = Nothing
@@ -119,12 +119,12 @@ Partial Public Class MainWindow
 
                         '解答エリアをコピー
                         Try
-                            oTemplateDoc.Selection.Goto(-1, , , mdlCommon.BOOKMARK_DOC(nDaimonID))
+                            oTemplateDoc.Selection.Goto(wdGoToBookmark, , , mdlCommon.BOOKMARK_DOC(nDaimonID))
                         Catch ex As Exception
                             ' The last question has no following bookmark, so the range stops at
                             ' the first answer bookmark. Goto(3, 3, 1) then steps back one line
                             ' (wdGoToLine, wdGoToPrevious), which leaves that line out.
-                            oTemplateDoc.Selection.Goto(-1, , , mdlCommon.BOOKMARK_ANS(0))
+                            oTemplateDoc.Selection.Goto(wdGoToBookmark, , , mdlCommon.BOOKMARK_ANS(0))
                             oTemplateDoc.Selection.Goto(3, 3, 1)
 
                         End Try
@@ -140,7 +140,7 @@ Partial Public Class MainWindow
                         oTemplateDoc.ActiveWindow.Close()
 
                         '以降で貼り付け
-                        oTemplateDoc.Selection.EndKey(6)
+                        oTemplateDoc.Selection.EndKey(wdStory)
                         oTemplateDoc.Selection.Collapse(0)
                         oTemplateDoc.Selection.InsertAfter(vbCrLf)
                         oTemplateDoc.Selection.Paste()
@@ -155,7 +155,7 @@ Partial Public Class MainWindow
                         End If
 
                         'ブックマークへ移動
-                        oTemplateDoc.Selection.Goto(-1, , , mdlCommon.BOOKMARK_ANS(nDaimonID - 1))
+                        oTemplateDoc.Selection.Goto(wdGoToBookmark, , , mdlCommon.BOOKMARK_ANS(nDaimonID - 1))
 
                         '貼り付け先を設定
                         nStart = oTemplateDoc.Selection.Start
@@ -164,12 +164,12 @@ Partial Public Class MainWindow
                             ' The answer range ends at the next answer bookmark. If that is
                             ' missing it ends at the 【解答】 bookmark, and failing that at the end of
                             ' the document.
-                            oTemplateDoc.Selection.Goto(-1, , , mdlCommon.BOOKMARK_ANS(nDaimonID))
+                            oTemplateDoc.Selection.Goto(wdGoToBookmark, , , mdlCommon.BOOKMARK_ANS(nDaimonID))
                         Catch ex As Exception
                             Try
-                                oTemplateDoc.Selection.Goto(-1, , , "【解答】")
+                                oTemplateDoc.Selection.Goto(wdGoToBookmark, , , "【解答】")
                             Catch
-                                oTemplateDoc.Selection.EndKey(6)
+                                oTemplateDoc.Selection.EndKey(wdStory)
                             End Try
 
                         End Try
@@ -183,7 +183,7 @@ Partial Public Class MainWindow
                         oTemplateDoc.ActiveWindow.Close()
 
                         '以降で貼り付け
-                        oTemplateDoc.Selection.EndKey(6)
+                        oTemplateDoc.Selection.EndKey(wdStory)
                         oTemplateDoc.Selection.Collapse(0)
 
                         oTemplateDoc.Selection.InsertAfter(vbCrLf)
@@ -203,14 +203,14 @@ Partial Public Class MainWindow
                                     sSerchString = mdlCommon.BOOKMARK_ANS(Right(sDaimonNo, 1) - 1)
                                 End If
                                 '解答を選択
-                                oTemplateDoc.Selection.GoTo(-1, , , sSerchString)
+                                oTemplateDoc.Selection.GoTo(wdGoToBookmark, , , sSerchString)
                                 oTemplateDoc.Selection.HomeKey() 'ctrl HOME
 
                             Catch ex As Exception
-                                oTemplateDoc.Selection.HomeKey(6)
+                                oTemplateDoc.Selection.HomeKey(wdStory)
                             End Try
                         Else
-                            oTemplateDoc.Selection.HomeKey(6)
+                            oTemplateDoc.Selection.HomeKey(wdStory)
                         End If
 
                         oTemplateDoc = Nothing
