@@ -732,7 +732,7 @@ Public Class MakeTestWizWindow
 
     Private Function GetFilePath(ByVal nRow As Integer, ByRef nDaimonID As Integer, Optional ByVal bAnsFile As Boolean = False) As String
         Dim sCommonNo As String = "", sFileNo As String, sFileNoSimple As String = ""
-        Dim sYear As String = "", sCategoryID As String = "", sWordPdfDir As String = "", sVersion As String = ""
+        Dim sDataDir As String = "", sCategoryID As String = "", sWordPdfDir As String = "", sErr As String = ""
 
         Try
             With CType(fgMakeTest.ItemsSource, DataView).Table
@@ -745,15 +745,15 @@ Public Class MakeTestWizWindow
                         ' dataDir is indexed by year minus 2000, so 2012 reads dataDir(12). A year
                         ' before 2000 gives a negative index; it throws, and the catch returns
                         ' whatever path has been built so far.
-                        sYear = LanrimexCommonSettings.Instance.dataDir(CInt(Val(GetYearFromFileName(sFileNoSimple)) - 2000))
+                        sDataDir = LanrimexCommonSettings.Instance.dataDir(GetYearFromFileName(sFileNoSimple) - 2000)
                         If LanrimexUserSettings.Instance.initDocApp.ToLower = "Word".ToLower Then
                             ' The "a" suffix is added only for answer files from 2010 on. Earlier
                             ' years keep question and answer in one file, and the bookmarks split
                             ' them. Example: a 2012 answer opens <name>a.doc, while a 2008 answer
                             ' opens the same <name>.doc as its question.
-                            sWordPdfDir = IO.Path.Combine(sYear, "Word", sCategoryID, sFileNoSimple & IIf(bAnsFile And 2010 <= Val(GetYearFromFileName(sFileNoSimple)), "a", "") & ".doc")
+                            sWordPdfDir = IO.Path.Combine(sDataDir, "Word", sCategoryID, sFileNoSimple & IIf(bAnsFile And 2010 <= GetYearFromFileName(sFileNoSimple), "a", "") & ".doc")
                         Else
-                            sWordPdfDir = IO.Path.Combine(sYear, "Ichitaro", sCategoryID, sFileNoSimple & IIf(bAnsFile And 2010 <= Val(GetYearFromFileName(sFileNoSimple)), "a", "") & ".jtd")
+                            sWordPdfDir = IO.Path.Combine(sDataDir, "Ichitaro", sCategoryID, sFileNoSimple & IIf(bAnsFile And 2010 <= GetYearFromFileName(sFileNoSimple), "a", "") & ".jtd")
                         End If
                         ' The CommonNo path is used only if that file exists. Otherwise the lookup
                         ' falls through to 問題コード. Exit Function inside Try still runs Finally,
@@ -765,21 +765,21 @@ Public Class MakeTestWizWindow
                 End If
 
                 sFileNo = .Rows(nRow).Item("問題コード").ToString
-                sVersion = GetFileNo(sFileNo, sFileNoSimple, nDaimonID)
-                If sVersion <> "" Then
-                    MessageBox.Show(sVersion, "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
+                sErr = GetFileNo(sFileNo, sFileNoSimple, nDaimonID)
+                If sErr <> "" Then
+                    MessageBox.Show(sErr, "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
                     ' The message has already been shown. The value returned is any path built in
                     ' the first pass, or "" when there was none.
                     Exit Function
                 End If
                 ' No existence check is made on this path. Callers test it with Dir before use.
                 sCategoryID = Strings.Left(sFileNo, 4)
-                sYear = LanrimexCommonSettings.Instance.dataDir(CInt(Val(GetYearFromFileName(sFileNoSimple)) - 2000))
+                sDataDir = LanrimexCommonSettings.Instance.dataDir(GetYearFromFileName(sFileNoSimple) - 2000)
 
                 If LanrimexUserSettings.Instance.initDocApp.ToLower = "Word".ToLower Then
-                    sWordPdfDir = IO.Path.Combine(sYear, "Word", sCategoryID, sFileNoSimple & IIf(bAnsFile And 2010 <= Val(GetYearFromFileName(sFileNoSimple)), "a", "") & ".doc")
+                    sWordPdfDir = IO.Path.Combine(sDataDir, "Word", sCategoryID, sFileNoSimple & IIf(bAnsFile And 2010 <= GetYearFromFileName(sFileNoSimple), "a", "") & ".doc")
                 Else
-                    sWordPdfDir = IO.Path.Combine(sYear, "Ichitaro", sCategoryID, sFileNoSimple & IIf(bAnsFile And 2010 <= Val(GetYearFromFileName(sFileNoSimple)), "a", "") & ".jtd")
+                    sWordPdfDir = IO.Path.Combine(sDataDir, "Ichitaro", sCategoryID, sFileNoSimple & IIf(bAnsFile And 2010 <= GetYearFromFileName(sFileNoSimple), "a", "") & ".jtd")
                 End If
 
             End With
@@ -917,8 +917,8 @@ Public Class MakeTestWizWindow
         Dim bIsOpen As Boolean = False
 
         Try
-            Dim nYear As Integer = CInt(Val(GetYearFromFileName(sDocFilePath)))
-            Dim nLength As Integer = 0
+            Dim nYear As Integer = GetYearFromFileName(sDocFilePath)
+            Dim nEnd As Integer = 0
             Dim nStart As Integer = 0
 
             With oWordDoc
@@ -938,10 +938,8 @@ Public Class MakeTestWizWindow
                     ''JumpBookmarkEnd   ''Sourcefile
                     JumpRegionEnd_Word(nFlg, nDaimonID, oWordDoc, nYear)
 
-                    nLength = .Selection.Start
-                    ' nLength holds an end position, not a length. The range runs from nStart to
-                    ' where JumpRegionEnd_Word left the cursor.
-                    .Selection.SetRange(nStart, nLength)
+                    nEnd = .Selection.Start
+                    .Selection.SetRange(nStart, nEnd)
                     .Selection.Copy()
 
                     .ActiveWindow.Close() ''Open file close
@@ -1119,7 +1117,7 @@ Public Class MakeTestWizWindow
         Dim bIsOpen As Boolean = False
 
         Try
-            Dim nYear As Integer = CInt(Val(GetYearFromFileName(sDocFilePath)))
+            Dim nYear As Integer = GetYearFromFileName(sDocFilePath)
             Dim oTaroLib As Object = oTaro.TaroLibrary
 
             bIsOpen = False

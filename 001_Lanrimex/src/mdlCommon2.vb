@@ -577,27 +577,27 @@ Err_mdlCommon2_MakeJokenTerm:
             Select Case nCase
                 Case 1
                     If Right(sCode(nNum), 4 - nMinLen) = sSelectStr Then
-                        pb_sSQLstringWhere = pb_sSQLstringWhere & "(  (NOT ISNULL(MainIndex.Bunrui1))AND LEFT(MainIndex.Bunrui1," & nMinLen.ToString & ")=" & Left(sCode(nNum), nMinLen.ToString)
-                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui2))AND LEFT(MainIndex.Bunrui2," & nMinLen.ToString & ")=" & Left(sCode(nNum), nMinLen.ToString)
-                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui3))AND LEFT(MainIndex.Bunrui3," & nMinLen.ToString & ")=" & Left(sCode(nNum), nMinLen.ToString)
-                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui4))AND LEFT(MainIndex.Bunrui4," & nMinLen.ToString & ")=" & Left(sCode(nNum), nMinLen.ToString)
-                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui5))AND LEFT(MainIndex.Bunrui5," & nMinLen.ToString & ")=" & Left(sCode(nNum), nMinLen.ToString)
-                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui6))AND LEFT(MainIndex.Bunrui6," & nMinLen.ToString & ")=" & Left(sCode(nNum), nMinLen.ToString)
-                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui7))AND LEFT(MainIndex.Bunrui7," & nMinLen.ToString & ")=" & Left(sCode(nNum), nMinLen.ToString)
-                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui8))AND LEFT(MainIndex.Bunrui8," & nMinLen.ToString & ")=" & Left(sCode(nNum), nMinLen.ToString) & ")"
+                        pb_sSQLstringWhere = pb_sSQLstringWhere & "(  (NOT ISNULL(MainIndex.Bunrui1))AND LEFT(MainIndex.Bunrui1," & nMinLen.ToString & ")=" & Left(sCode(nNum), nMinLen)
+                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui2))AND LEFT(MainIndex.Bunrui2," & nMinLen.ToString & ")=" & Left(sCode(nNum), nMinLen)
+                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui3))AND LEFT(MainIndex.Bunrui3," & nMinLen.ToString & ")=" & Left(sCode(nNum), nMinLen)
+                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui4))AND LEFT(MainIndex.Bunrui4," & nMinLen.ToString & ")=" & Left(sCode(nNum), nMinLen)
+                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui5))AND LEFT(MainIndex.Bunrui5," & nMinLen.ToString & ")=" & Left(sCode(nNum), nMinLen)
+                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui6))AND LEFT(MainIndex.Bunrui6," & nMinLen.ToString & ")=" & Left(sCode(nNum), nMinLen)
+                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui7))AND LEFT(MainIndex.Bunrui7," & nMinLen.ToString & ")=" & Left(sCode(nNum), nMinLen)
+                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui8))AND LEFT(MainIndex.Bunrui8," & nMinLen.ToString & ")=" & Left(sCode(nNum), nMinLen) & ")"
                     Else
                         MakeJokenBunrui2(sCode(nNum))
                     End If
                 Case 2
                     If Right(sCode(nNum), 4 - nMaxLen) = sCheckStr Then
-                        pb_sSQLstringWhere = pb_sSQLstringWhere & "(  (NOT ISNULL(MainIndex.Bunrui1))AND LEFT(MainIndex.Bunrui1," & nMaxLen.ToString & ")=" & Left(sCode(nNum), nMaxLen.ToString)
-                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui2))AND LEFT(MainIndex.Bunrui2," & nMaxLen.ToString & ")=" & Left(sCode(nNum), nMaxLen.ToString)
-                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui3))AND LEFT(MainIndex.Bunrui3," & nMaxLen.ToString & ")=" & Left(sCode(nNum), nMaxLen.ToString)
-                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui4))AND LEFT(MainIndex.Bunrui4," & nMaxLen.ToString & ")=" & Left(sCode(nNum), nMaxLen.ToString)
-                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui5))AND LEFT(MainIndex.Bunrui5," & nMaxLen.ToString & ")=" & Left(sCode(nNum), nMaxLen.ToString)
-                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui6))AND LEFT(MainIndex.Bunrui6," & nMaxLen.ToString & ")=" & Left(sCode(nNum), nMaxLen.ToString)
-                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui7))AND LEFT(MainIndex.Bunrui7," & nMaxLen.ToString & ")=" & Left(sCode(nNum), nMaxLen.ToString)
-                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui8))AND LEFT(MainIndex.Bunrui8," & nMaxLen.ToString & ")=" & Left(sCode(nNum), nMaxLen.ToString) & ")"
+                        pb_sSQLstringWhere = pb_sSQLstringWhere & "(  (NOT ISNULL(MainIndex.Bunrui1))AND LEFT(MainIndex.Bunrui1," & nMaxLen.ToString & ")=" & Left(sCode(nNum), nMaxLen)
+                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui2))AND LEFT(MainIndex.Bunrui2," & nMaxLen.ToString & ")=" & Left(sCode(nNum), nMaxLen)
+                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui3))AND LEFT(MainIndex.Bunrui3," & nMaxLen.ToString & ")=" & Left(sCode(nNum), nMaxLen)
+                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui4))AND LEFT(MainIndex.Bunrui4," & nMaxLen.ToString & ")=" & Left(sCode(nNum), nMaxLen)
+                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui5))AND LEFT(MainIndex.Bunrui5," & nMaxLen.ToString & ")=" & Left(sCode(nNum), nMaxLen)
+                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui6))AND LEFT(MainIndex.Bunrui6," & nMaxLen.ToString & ")=" & Left(sCode(nNum), nMaxLen)
+                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui7))AND LEFT(MainIndex.Bunrui7," & nMaxLen.ToString & ")=" & Left(sCode(nNum), nMaxLen)
+                        pb_sSQLstringWhere = pb_sSQLstringWhere & " OR(NOT ISNULL(MainIndex.Bunrui8))AND LEFT(MainIndex.Bunrui8," & nMaxLen.ToString & ")=" & Left(sCode(nNum), nMaxLen) & ")"
                     Else
                         MakeJokenBunrui2(sCode(nNum))
                     End If
@@ -1605,10 +1605,10 @@ Err_mdlCommon2_AddTestLogIndex:
         dtChk = dtNow
 
         ' 前回チェック時(期限日付算出の基準時間)
-        Using bfw As Microsoft.Win32.RegistryKey = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.CurrentUser, Microsoft.Win32.RegistryView.Registry32)
-            Using bfwx = bfw.OpenSubKey("SOFTWARE\LANRILOR\LANRIMEX2019\" & LanrimexSettings.Instance.subjectNameEN, Microsoft.Win32.RegistryKeyPermissionCheck.Default)
-                If bfwx IsNot Nothing Then
-                    sChkTime = bfwx.GetValue("WebUpdateTime", "").ToString
+        Using baseKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.CurrentUser, Microsoft.Win32.RegistryView.Registry32)
+            Using regKey = baseKey.OpenSubKey("SOFTWARE\LANRILOR\LANRIMEX2019\" & LanrimexSettings.Instance.subjectNameEN, Microsoft.Win32.RegistryKeyPermissionCheck.Default)
+                If regKey IsNot Nothing Then
+                    sChkTime = regKey.GetValue("WebUpdateTime", "").ToString
                     If sChkTime <> "" Then
                         dtChk = CDate("#" & sChkTime & "#")
                     Else
@@ -1619,10 +1619,10 @@ Err_mdlCommon2_AddTestLogIndex:
                     If dtNow <= dtChk Then
                         Exit Function
                     End If
-                    bfwx.Close()
+                    regKey.Close()
                 End If
             End Using
-            bfw.Close()
+            baseKey.Close()
         End Using
 
         Select Case nUpdateMode
