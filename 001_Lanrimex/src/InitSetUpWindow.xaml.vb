@@ -100,9 +100,9 @@ Public Class InitSetUpWindow
                 ' Any error not handled inside this block is dropped by the outer Catch without a
                 ' message.
                 Try
-                    ' The previous edition's year, e.g. "Lanrimex2018".
-                    Dim upYear As String = "Lanrimex" & (2019 - 1).ToString("D4")
-                    Dim sProgramName As String = upYear & IIf(MY_SUBJECT_CODE = "T" Or MY_SUBJECT_CODE = "Z", "地学・総合", LanrimexSettings.Instance.subjectNameJP)
+                    ' The previous edition's product name, e.g. "Lanrimex2018".
+                    Dim sPrevProduct As String = "Lanrimex" & (CInt(CURRENT_PROGRAM_YEAR) - 1).ToString("D4")
+                    Dim sProgramName As String = sPrevProduct & IIf(MY_SUBJECT_CODE = "T" Or MY_SUBJECT_CODE = "Z", "地学・総合", LanrimexSettings.Instance.subjectNameJP)
                     ' An empty result means no matching uninstall entry was found.
                     Dim sUninstallCommand As String = GetUninstallCommand(sProgramName)
                     If sUninstallCommand <> "" Then
@@ -132,7 +132,7 @@ Public Class InitSetUpWindow
                                         ' Error number 5 is ignored; any other error is shown and
                                         ' ends the handler.
                                         .StartInfo.FileName = Path.Combine(LanrimexCommonSettings.Instance.initInstallDir, "LanrimexRegTool.exe")
-                                        .StartInfo.Arguments = "del " & upYear & "\" & LanrimexSettings.Instance.subjectNameEN
+                                        .StartInfo.Arguments = "del " & sPrevProduct & "\" & LanrimexSettings.Instance.subjectNameEN
                                         .Start()
                                         .WaitForExit()
                                         Dim rtn As Integer = .ExitCode
@@ -156,13 +156,13 @@ Public Class InitSetUpWindow
                         ' that key exists.
                         If sUninstallCommand = "" And MY_SUBJECT_CODE = "T" Then
                             Using baseKey As RegistryKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32)
-                                Using regKey As RegistryKey = baseKey.OpenSubKey("SOFTWARE\LANRILOR\" & upYear & "\Earth", RegistryKeyPermissionCheck.Default)
+                                Using regKey As RegistryKey = baseKey.OpenSubKey("SOFTWARE\LANRILOR\" & sPrevProduct & "\Earth", RegistryKeyPermissionCheck.Default)
                                     If regKey IsNot Nothing Then
                                         Try
                                             Using obProcess = New Process
                                                 With obProcess
                                                     .StartInfo.FileName = Path.Combine(LanrimexCommonSettings.Instance.initInstallDir, "LanrimexRegTool.exe")
-                                                    .StartInfo.Arguments = "del " & upYear & "\" & "Earth"
+                                                    .StartInfo.Arguments = "del " & sPrevProduct & "\" & "Earth"
                                                     .Start()
                                                     .WaitForExit()
                                                     .Close()
@@ -183,13 +183,13 @@ Public Class InitSetUpWindow
                         End If
                         If sUninstallCommand = "" And MY_SUBJECT_CODE = "Z" Then
                             Using baseKey As RegistryKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32)
-                                Using regKey As RegistryKey = baseKey.OpenSubKey("SOFTWARE\LANRILOR\" & upYear & "\General", RegistryKeyPermissionCheck.Default)
+                                Using regKey As RegistryKey = baseKey.OpenSubKey("SOFTWARE\LANRILOR\" & sPrevProduct & "\General", RegistryKeyPermissionCheck.Default)
                                     If regKey IsNot Nothing Then
                                         Try
                                             Using obProcess = New Process
                                                 With obProcess
                                                     .StartInfo.FileName = Path.Combine(LanrimexCommonSettings.Instance.initInstallDir, "LanrimexRegTool.exe")
-                                                    .StartInfo.Arguments = "del " & upYear & "\" & "General"
+                                                    .StartInfo.Arguments = "del " & sPrevProduct & "\" & "General"
                                                     .Start()
                                                     .WaitForExit()
                                                     .Close()
@@ -223,7 +223,7 @@ Public Class InitSetUpWindow
     ''' If the Uninstall key itself cannot be opened, the exception reaches the caller.
     ''' </summary>
     Private Function GetUninstallCommand(sProgramName As String) As String
-        Dim sKeyName As String = ""
+        Dim sUninstallString As String = ""
         Const subKey As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall\"
         Using baseKey As RegistryKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32)
             Using regKey As RegistryKey = baseKey.OpenSubKey(subKey, RegistryKeyPermissionCheck.Default)
@@ -232,7 +232,7 @@ Public Class InitSetUpWindow
                         If regSubKey IsNot Nothing Then
                             Try
                                 If regSubKey.GetValue("Publisher").ToString = "株式会社torvevo" And regSubKey.GetValue("DisplayName").ToString = sProgramName Then
-                                    sKeyName = regSubKey.GetValue("UninstallString").ToString
+                                    sUninstallString = regSubKey.GetValue("UninstallString").ToString
                                     Exit For
                                 End If
                                 regSubKey.Close()
@@ -245,7 +245,7 @@ Public Class InitSetUpWindow
             End Using
             baseKey.Close()
         End Using
-        Return sKeyName
+        Return sUninstallString
     End Function
     ''' <summary>
     ''' The wizard starts on welcome panel 1.
@@ -828,17 +828,17 @@ Public Class InitSetUpWindow
                 ' rdoTargetAll is chosen. Example: "10010000" checks すべてのファイル and Word with the
                 ' target on, while "30030000" gives the same checks with the target off. A string
                 ' shorter than eight characters throws here.
-                Dim bSepa As Boolean = Not (.updateFile.Replace("2", "").Length < .updateFile.Length Or .updateFile.Replace("3", "").Length < .updateFile.Length)
-                rdoUpdateFileAll.IsChecked = (.updateFile.Substring(0, 1) = IIf(bSepa, "1", "3"))
-                rdoUpdateFileParts.IsChecked = (.updateFile.Substring(1, 1) = IIf(bSepa, "1", "3"))
-                rdoUpdateFileManual.IsChecked = (.updateFile.Substring(2, 1) = IIf(bSepa, "1", "3"))
-                chkUpdateFileWord.IsChecked = (.updateFile.Substring(3, 1) = IIf(bSepa, "1", "3"))
-                chkUpdateFileIchitaro.IsChecked = (.updateFile.Substring(4, 1) = IIf(bSepa, "1", "3"))
-                chkUpdateFilePDF.IsChecked = (.updateFile.Substring(5, 1) = IIf(bSepa, "1", "3"))
-                chkUpdateFileTXT.IsChecked = (.updateFile.Substring(6, 1) = IIf(bSepa, "1", "3"))
-                chkUpdateFileTXT0.IsChecked = (.updateFile.Substring(7, 1) = IIf(bSepa, "1", "3"))
-                rdoTargetAll.IsChecked = bSepa
-                rdoTargetNotAll.IsChecked = Not bSepa
+                Dim bUpdateFileAll As Boolean = Not (.updateFile.Replace("2", "").Length < .updateFile.Length Or .updateFile.Replace("3", "").Length < .updateFile.Length)
+                rdoUpdateFileAll.IsChecked = (.updateFile.Substring(0, 1) = IIf(bUpdateFileAll, "1", "3"))
+                rdoUpdateFileParts.IsChecked = (.updateFile.Substring(1, 1) = IIf(bUpdateFileAll, "1", "3"))
+                rdoUpdateFileManual.IsChecked = (.updateFile.Substring(2, 1) = IIf(bUpdateFileAll, "1", "3"))
+                chkUpdateFileWord.IsChecked = (.updateFile.Substring(3, 1) = IIf(bUpdateFileAll, "1", "3"))
+                chkUpdateFileIchitaro.IsChecked = (.updateFile.Substring(4, 1) = IIf(bUpdateFileAll, "1", "3"))
+                chkUpdateFilePDF.IsChecked = (.updateFile.Substring(5, 1) = IIf(bUpdateFileAll, "1", "3"))
+                chkUpdateFileTXT.IsChecked = (.updateFile.Substring(6, 1) = IIf(bUpdateFileAll, "1", "3"))
+                chkUpdateFileTXT0.IsChecked = (.updateFile.Substring(7, 1) = IIf(bUpdateFileAll, "1", "3"))
+                rdoTargetAll.IsChecked = bUpdateFileAll
+                rdoTargetNotAll.IsChecked = Not bUpdateFileAll
 
                 ' Any level other than "admin", in any letter case, is stored as "normal".
                 If .userLevel.ToLower <> "admin".ToLower Then
@@ -885,7 +885,7 @@ Public Class InitSetUpWindow
                     Dim sInstallDir As String = ""
                     ' Scans the earlier editions, 2002 through 2018; the current edition's own key
                     ' is not read in this branch.
-                    For nYear = 2002 To (2019 - 1)
+                    For nYear = 2002 To (CInt(CURRENT_PROGRAM_YEAR) - 1)
                         Using regKey As RegistryKey = baseKey.OpenSubKey("SOFTWARE\LANRILOR\Lanrimex" & nYear.ToString("D4") & "\" & LanrimexSettings.Instance.subjectNameEN, RegistryKeyPermissionCheck.Default)
                             If regKey IsNot Nothing Then
                                 ' Only editions whose InstallDir value is non-empty are listed.
@@ -907,7 +907,7 @@ Public Class InitSetUpWindow
                     End If
 
                     SetRegValueUAC(True, True, "", "", "")
-                    For nYear = 2002 To (2019 - 1)
+                    For nYear = 2002 To (CInt(CURRENT_PROGRAM_YEAR) - 1)
                         Using regKey As RegistryKey = baseKey.OpenSubKey("SOFTWARE\LANRILOR\Lanrimex" & nYear.ToString("D4") & "\" & LanrimexSettings.Instance.subjectNameEN, RegistryKeyPermissionCheck.Default)
                             If regKey IsNot Nothing Then
                                 ' An old edition can hold DataDir00 up to its own year's index
@@ -961,7 +961,7 @@ Public Class InitSetUpWindow
                     ' Every pass opens the same current-edition key, so together the passes cover
                     ' DataDir00 through DataDir19. Nothing is written to the registry on this
                     ' path; only support flags and checkboxes change.
-                    For nYear = 2000 To 2019
+                    For nYear = 2000 To CInt(CURRENT_PROGRAM_YEAR)
                         Using regKey As RegistryKey = baseKey.OpenSubKey("SOFTWARE\LANRILOR\Lanrimex2019\" & LanrimexSettings.Instance.subjectNameEN, RegistryKeyPermissionCheck.Default)
                             If regKey IsNot Nothing Then
                                 For i = 2000 To nYear

@@ -130,7 +130,7 @@ Public Class SucceedDBWindow
             ' starts.
             Call DoEvents()
 
-            Dim oldcmd As New System.Data.OleDb.OleDbCommand
+            Dim newIndexCmd As New System.Data.OleDb.OleDbCommand
             Dim newcmd As New System.Data.OleDb.OleDbCommand
             Dim updcmd As New System.Data.OleDb.OleDbCommand
 
@@ -184,9 +184,8 @@ Public Class SucceedDBWindow
                             updateedcn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & strUpdateLogFilePath & ";Jet OLEDB:Database Password=DB_PASSWORD;"
 
                             newcn.Open()
-                            ' Despite its name, oldcmd runs against the new database. Reads from
-                            ' the old database go only through the adapters on oldcn.
-                            oldcmd.Connection = newcn
+                            ' Reads from the old database go only through the adapters on oldcn.
+                            newIndexCmd.Connection = newcn
 
                             'キーワードデータの移動（取り込みはせず、すべてアップデート可）
                             If chkFreeWord.IsChecked Then
@@ -206,8 +205,8 @@ Public Class SucceedDBWindow
                                                  "'" & Replace("" & keywdtable.Rows(i)("KeyWord"), "'", "''", 1, -1, CompareMethod.Text) & "'," &
                                                  "'" & Format(CDate("" & keywdtable.Rows(i)("KeyDate")), "yyyy/MM/dd HH:mm:ss") & "'" &
                                                  ")"
-                                        oldcmd.CommandText = strSQL
-                                        oldcmd.ExecuteNonQuery()
+                                        newIndexCmd.CommandText = strSQL
+                                        newIndexCmd.ExecuteNonQuery()
                                     Next i
                                     keywdtable = Nothing
                                 End Using
@@ -243,8 +242,8 @@ Public Class SucceedDBWindow
                                                     "''," &
                                                     "'" & Replace("" & historytable.Rows(i)("SetName"), "'", "''", 1, -1, CompareMethod.Text) & "'" &
                                                     ")"
-                                        oldcmd.CommandText = strSQL
-                                        oldcmd.ExecuteNonQuery()
+                                        newIndexCmd.CommandText = strSQL
+                                        newIndexCmd.ExecuteNonQuery()
                                     Next i
                                     historytable = Nothing
                                 End Using
