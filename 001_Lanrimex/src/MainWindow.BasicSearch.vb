@@ -41,15 +41,15 @@ Partial Public Class MainWindow
             Dim lastEnd As Integer = 0 '最後の終了
             Dim beforeEnd As Integer = 0 'その前の終了
             
-            Dim f0 As Boolean = True
+            Dim bFirst As Boolean = True
             Dim str As String = "MainIndex.NendoCode IN("
-            For nendo As Integer = 2000 To CInt("2019")
+            For nendo As Integer = 2000 To CInt(NENDO_NOW)
                 For Each checkbox As CheckBox In CType(modeKihon.Content, DependencyObject).DescendantsAndSelf().OfType(Of CheckBox)()
                     If checkbox.Name.Substring(0, 10).Equals("chkJKNendo") AndAlso checkbox.Name.Substring(10).Equals(CStr(nendo)) Then
                         If checkbox.IsChecked = True Then
                             'チェックONの場合
-                            If f0 = True Then
-                                f0 = False
+                            If bFirst = True Then
+                                bFirst = False
                                 str &= CStr(nendo)
                             Else
                                 str &= "," & CStr(nendo)

@@ -12,23 +12,23 @@ Partial Public Class MainWindow
         Dim stMsg As String = ""
         Dim bErr As Boolean = False
         Dim rect As Drawing.Rectangle
-        Dim i, j As Integer
+        Dim nDpiX, nDpiY As Integer
 
         Try
 
             ' SystemParameters exposes no public DPI, so the non-public static DpiX and Dpi
             ' properties are read by reflection. If either property is missing, GetProperty
             ' returns Nothing and the Catch below reports the error.
-            i = CInt(GetType(SystemParameters).GetProperty("DpiX", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing, Nothing))
-            j = CInt(GetType(SystemParameters).GetProperty("Dpi", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing, Nothing))
+            nDpiX = CInt(GetType(SystemParameters).GetProperty("DpiX", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing, Nothing))
+            nDpiY = CInt(GetType(SystemParameters).GetProperty("Dpi", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing, Nothing))
 
             Dim scr As Forms.Screen = Forms.Screen.FromHandle(New System.Windows.Interop.WindowInteropHelper(Me).Handle)
             rect = scr.WorkingArea
             ' The working area is in physical pixels and window sizes are in 96-per-inch units.
             ' For example, 1920 px at 144 dpi gives 1920 * 96 / 144 = 1280 units.
-            Dim iWMax = CInt(rect.Width * 96 / i)
+            Dim iWMax = CInt(rect.Width * 96 / nDpiX)
             rect = scr.WorkingArea
-            Dim iHMax = CInt(rect.Height * 96 / j)
+            Dim iHMax = CInt(rect.Height * 96 / nDpiY)
             If Me.Width >= iWMax Then
                 ' WPF keeps Width at or above MinWidth, so the minimum is lowered first. Otherwise
                 ' the 20-unit margin would be clamped away.
@@ -127,7 +127,7 @@ Partial Public Class MainWindow
             If LanrimexSettings.Instance.userLevelWindows.ToLower = "admin".ToLower Then
                 ' "noupdate" anywhere in the argument options, in any case, skips the automatic
                 ' web update.
-                If 0 <= CStr(pb_sArgOption).IndexOf("noupdate", StringComparison.OrdinalIgnoreCase) Then
+                If 0 <= pb_sArgOption.IndexOf("noupdate", StringComparison.OrdinalIgnoreCase) Then
                 Else
                     If AutoWebUpdate() Then
                         Exit Sub
@@ -200,7 +200,7 @@ Partial Public Class MainWindow
             MenuESearchArea.IsChecked = True
             MenuEPreviewArea.IsChecked = True
             With AreaPrevWidth
-                .MinWidth = New GridLength(360).Value
+                .MinWidth = 360
                 .Width = New GridLength(CDbl(LanrimexUserSettings.Instance.areaPreviewWidth))
             End With
 

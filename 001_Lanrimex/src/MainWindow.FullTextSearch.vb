@@ -524,8 +524,8 @@ Partial Public Class MainWindow
                         Exit Function
                     End If
                     'フレーズ以外（ダブルクォーテーションで前後に検索文字列がない場合
-                    If 5 < strKeywordArray.Length Then
-                        MessageBox.Show("キーワードは" & CStr(5) & "個以下で指定してください。", "エラー", MessageBoxButton.OK, MessageBoxImage.Warning)
+                    If MAX_JK_FREEWORD < strKeywordArray.Length Then
+                        MessageBox.Show("キーワードは" & CStr(MAX_JK_FREEWORD) & "個以下で指定してください。", "エラー", MessageBoxButton.OK, MessageBoxImage.Warning)
                         Exit Function
                     End If
                 End If

@@ -134,17 +134,17 @@ Partial Public Class MainWindow
 
                 ' ディスク
                 Dim DiskInfo As String = "■■■■ ディスク ■■■■" & vbCrLf
-                For Each usbDrive As DriveInfo In DriveInfo.GetDrives
-                    DiskInfo &= usbDrive.Name
+                For Each drive As DriveInfo In DriveInfo.GetDrives
+                    DiskInfo &= drive.Name
                     ' A drive that is not ready (for example an empty optical drive) would throw
                     ' on the size and format reads, so only its name is written.
-                    If usbDrive.IsReady = True Then
-                        Dim usbInfo As New DriveInfo(usbDrive.Name.Substring(0, 1))
-                        DiskInfo &= vbTab & usbDrive.DriveFormat & vbTab & usbDrive.DriveType.ToString() & vbTab & usbDrive.VolumeLabel & vbCrLf
-                        DiskInfo &= String.Format("容量　　　　　　 : {0:#,0} Bytes", usbInfo.TotalSize) & vbCrLf
-                        DiskInfo &= String.Format("空き容量　　　　 : {0:#,0} Bytes", usbInfo.TotalFreeSpace) & vbCrLf
+                    If drive.IsReady = True Then
+                        Dim driveSpace As New DriveInfo(drive.Name.Substring(0, 1))
+                        DiskInfo &= vbTab & drive.DriveFormat & vbTab & drive.DriveType.ToString() & vbTab & drive.VolumeLabel & vbCrLf
+                        DiskInfo &= String.Format("容量　　　　　　 : {0:#,0} Bytes", driveSpace.TotalSize) & vbCrLf
+                        DiskInfo &= String.Format("空き容量　　　　 : {0:#,0} Bytes", driveSpace.TotalFreeSpace) & vbCrLf
                         ' No line break here. The break after the If covers both branches.
-                        DiskInfo &= String.Format("ユーザの空き容量 : {0:#,0} Bytes", usbInfo.AvailableFreeSpace)
+                        DiskInfo &= String.Format("ユーザの空き容量 : {0:#,0} Bytes", driveSpace.AvailableFreeSpace)
                     Else
                         DiskInfo &= vbTab & "Not Ready"
                     End If
@@ -189,15 +189,15 @@ Partial Public Class MainWindow
                     regkeyHKLM.Close()
                 End Using
                 ' HKCUのINFOキー配下の全キー
-                Using regkeyHKLM As RegistryKey = _
+                Using regkeyHKCU As RegistryKey = _
                        RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.CurrentUser,
                                                Microsoft.Win32.RegistryView.Registry32)
-                    Using regkeyLanrimex As RegistryKey = regkeyHKLM.OpenSubKey("SOFTWARE\LANRILOR\LANRIMEX2019\",
+                    Using regkeyLanrimex As RegistryKey = regkeyHKCU.OpenSubKey("SOFTWARE\LANRILOR\LANRIMEX2019\",
                                                                            RegistryKeyPermissionCheck.Default)
                         If regkeyLanrimex IsNot Nothing Then
                             For Each strDDKey As String In regkeyLanrimex.GetSubKeyNames
                                 regInfo &= "[HKCU\SOFTWARE\LANRILOR\LANRIMEX2019\" & strDDKey & "]" & vbCrLf
-                                Using regkeyDD As RegistryKey = regkeyHKLM.OpenSubKey("SOFTWARE\LANRILOR\LANRIMEX2019\" & strDDKey, RegistryKeyPermissionCheck.Default)
+                                Using regkeyDD As RegistryKey = regkeyHKCU.OpenSubKey("SOFTWARE\LANRILOR\LANRIMEX2019\" & strDDKey, RegistryKeyPermissionCheck.Default)
                                     For Each strVName As String In regkeyDD.GetValueNames
                                         regInfo &= strVName & "=" & regkeyDD.GetValue(strVName) & vbCrLf
                                     Next
@@ -207,7 +207,7 @@ Partial Public Class MainWindow
                             regkeyLanrimex.Close()
                         End If
                     End Using
-                    regkeyHKLM.Close()
+                    regkeyHKCU.Close()
                 End Using
 
                 regInfo &= vbCrLf
@@ -291,9 +291,9 @@ Partial Public Class MainWindow
         Try
             Dim dlg As New Microsoft.Win32.OpenFileDialog
             dlg.Filter = sFilter
-            ' CInt("2019") - 2000 = 19, so slots 19 down to 0 are tried. The highest non-empty
+            ' Slots CInt(NENDO_NOW) - 2000 (19 for 2019) down to 0 are tried. The highest non-empty
             ' dataDir wins, and with all empty no dialog is shown.
-            For i As Integer = CInt("2019") - 2000 To 0 Step -1
+            For i As Integer = CInt(NENDO_NOW) - 2000 To 0 Step -1
                 If LanrimexCommonSettings.Instance.dataDir(i) = "" Then Continue For
                 'ファイル名が入っていない それならお任せ
                 dlg.RestoreDirectory = True
@@ -343,7 +343,7 @@ Partial Public Class MainWindow
             With AreaPrevWidth
                 ' While shown, the column can't shrink below 360. The width comes back from the
                 ' saved user setting.
-                .MinWidth = New GridLength(360).Value
+                .MinWidth = 360
                 .Width = New GridLength(LanrimexUserSettings.Instance.areaPreviewWidth)
             End With
             With btnAreaPrevSplitter
@@ -356,7 +356,7 @@ Partial Public Class MainWindow
             With AreaPrevWidth
                 ' MinWidth must drop to 0 as well, or the 360 minimum would keep the column from
                 ' collapsing.
-                .MinWidth = New GridLength(0).Value
+                .MinWidth = 0
                 .Width = New GridLength(0)
             End With
             With btnAreaPrevSplitter

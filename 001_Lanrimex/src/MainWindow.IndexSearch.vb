@@ -535,7 +535,7 @@ Partial Public Class MainWindow
                 ' The list has two parts. First come up to three entries of this letter that have
                 ' a SearchDate, newest first, with ties broken by SakuinID. The rest of the letter
                 ' follows, ordered by SakuinID.
-                sSQL = "SELECT TOP " & CStr(3) & _
+                sSQL = "SELECT TOP " & CStr(SAKUIN_TOP_BOLD) & _
                     " DisplayName, SakuinID, SearchName1, SearchName2, SearchName3" & _
                     " FROM SakuinIndex" & _
                     " WHERE FirstLetter = '" & sMoji & "'" & _
@@ -578,11 +578,10 @@ Partial Public Class MainWindow
                 sSQL = "SELECT DisplayName, SakuinID, SearchName1, SearchName2, SearchName3" & _
                     " FROM SakuinIndex" & _
                     " WHERE FirstLetter = '" & sMoji & "'"
-                For i = 0 To 2
+                For i = 0 To SAKUIN_TOP_BOLD - 1
                     ' Each recent entry is excluded by ID so it is not listed twice. Slots of nID
                     ' that were not filled stay 0, so with fewer than three recent entries the
-                    ' extra conditions exclude SakuinID 0. The bound 0 To 2 must match TOP 3
-                    ' above.
+                    ' extra conditions exclude SakuinID 0.
                     sSQL &= " AND SakuinID <> " & CStr(nID(i))
                 Next
                 sSQL &= " ORDER BY SakuinID"

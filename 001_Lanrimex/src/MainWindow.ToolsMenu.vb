@@ -308,7 +308,7 @@ Partial Public Class MainWindow
 
             ' The limit is 1000 rows; exactly 1000 is allowed. The check runs before the dialog,
             ' so the user is not asked for a file name only to be refused.
-            If CInt("1000") < fgResult.Rows.Count Then
+            If 1000 < fgResult.Rows.Count Then
                 MessageBox.Show("エクスポート処理する行が多すぎます。" & vbCrLf &
                                 "1000件以内に絞りこんでください。", "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
                 Exit Sub
@@ -606,7 +606,7 @@ Partial Public Class MainWindow
                 sAns = ""
                 ' Candidates are tried from newest to oldest: 2019 gives ManualLanrimex19.pdf and 2004
                 ' gives ManualLanrimex04.pdf. The first file that exists wins.
-                For I As Integer = CInt("2019") To 2004 Step -1
+                For I As Integer = CInt(NENDO_NOW) To 2004 Step -1
                     sAns = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location), "ManualLanrimex?.pdf".Replace("?", (I - 2000).ToString("D2")))
                     ' Dir returns an empty string when the file does not exist.
                     If "" <> Dir(sAns) Then
