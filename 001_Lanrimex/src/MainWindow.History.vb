@@ -16,9 +16,9 @@ Partial Public Class MainWindow
     Private Sub ViewHistory()
         Dim sErrMsg As String = ""
         Dim allHistory() As HISTORY = Nothing '履歴全件取得
-        Dim sNode1 As String = "" '履歴日付項目内容
-        Dim sNode2 As String = "" 'セット名項目内容
-        Dim sNode3 As String = "" '大問項目内容
+        Dim sNodeText As String = "" '現在の行の項目内容（履歴日付またはTestID）
+        Dim sLastDay As String = "" '直前の履歴日付項目内容
+        Dim sLastTestID As String = "" '直前のTestID
 
         Dim objHis1 As C1TreeViewItem = Nothing '履歴日付項目
         Dim objHis2 As C1TreeViewItem = Nothing 'セット名項目
@@ -44,47 +44,46 @@ Partial Public Class MainWindow
                 Exit Sub
             End If
 
-            sNode1 = ""
-            sNode2 = ""
-            sNode3 = ""
+            sNodeText = ""
+            sLastDay = ""
+            sLastTestID = ""
 
             ' Tree building depends on the ORDER BY in GetHistoryAll. Rows arrive grouped by day,
             ' then by TestID, so a new day node starts whenever the day text changes, and a new
-            ' set node starts whenever TestID changes within that day. sNode1 is scratch, sNode2
-            ' holds the last day and sNode3 holds the last TestID.
+            ' set node starts whenever TestID changes within that day.
             For intCnt As Integer = LBound(allHistory) To UBound(allHistory)
 
                 ''履歴日付項目
-                sNode1 = Mid$(allHistory(intCnt).dtDate.ToString("yyyy/MM/dd"), 1, 10)
+                sNodeText = Mid$(allHistory(intCnt).dtDate.ToString("yyyy/MM/dd"), 1, 10)
                 ' "/" in a custom date format is the current culture's date separator. This header
                 ' text is later parsed by CDate and matched against LEFT(Date,10) when deleting.
-                If sNode1 <> sNode2 Then
+                If sNodeText <> sLastDay Then
                     objHis1 = New C1TreeViewItem()
                     ' Tag marks depth: "0" is a day, "1" a set and "2" a question.
                     ' CopyToWelFromHistory branches on this value.
                     objHis1.Tag = "0"
-                    objHis1.Header = sNode1
+                    objHis1.Header = sNodeText
                     tvHistory.Items.Add(objHis1)
-                    sNode2 = sNode1
-                    sNode3 = ""
+                    sLastDay = sNodeText
+                    sLastTestID = ""
                 End If
 
                 'セット名項目
-                sNode1 = allHistory(intCnt).nTestID.ToString
-                ' sNode3 is reset when a new day starts, so the same TestID under a new day still
-                ' gets its own set node.
-                If sNode1 <> sNode3 Then
+                sNodeText = allHistory(intCnt).nTestID.ToString
+                ' sLastTestID is reset when a new day starts, so the same TestID under a new day
+                ' still gets its own set node.
+                If sNodeText <> sLastTestID Then
                     objHis2 = New C1TreeViewItem()
                     objHis2.Tag = "1"
                     ' A blank set name shows the TestID text instead, and that header text is what
                     ' later gets passed on as the set name.
                     If Trim$(allHistory(intCnt).sSetName) = "" Then
-                        objHis2.Header = sNode1
+                        objHis2.Header = sNodeText
                     Else
                         objHis2.Header = Trim$(allHistory(intCnt).sSetName)
                     End If
                     objHis1.Items.Add(objHis2)
-                    sNode3 = sNode1
+                    sLastTestID = sNodeText
                 End If
 
                 '問題項目
@@ -95,7 +94,7 @@ Partial Public Class MainWindow
                 ' every later field.
                 objHis3.Header = allHistory(intCnt).sDaimonNo & "|" & allHistory(intCnt).sNendoCode & "|" & allHistory(intCnt).sKousyuName & "|" & allHistory(intCnt).sPrefName & "|" & allHistory(intCnt).sDaigakumei & "|" & allHistory(intCnt).sGakubuGakka & "|" & allHistory(intCnt).sNitteiHoushiki
                 ' objHis1 and objHis2 are always set here, because the first row always differs
-                ' from the empty sNode2 and from sNode3, which is reset to "".
+                ' from the empty sLastDay and from sLastTestID, which is reset to "".
                 objHis2.Items.Add(objHis3)
 
             Next
@@ -271,10 +270,10 @@ Partial Public Class MainWindow
                     If Not bItemOnly Then
                         ' Counts questions under the day across all sets. More than one selects
                         ' the one-time duplicate summary over the per-item notice.
-                        Dim iSetCont As Integer = 0
+                        Dim nQuestionCount As Integer = 0
                         For Each obj1 As C1TreeViewItem In tvHistory.SelectedItem.Items
                             For Each obj2 As C1TreeViewItem In obj1.Items
-                                iSetCont = iSetCont + 1
+                                nQuestionCount = nQuestionCount + 1
                             Next
                         Next
 
@@ -302,7 +301,7 @@ Partial Public Class MainWindow
                                         bDataChk = True
                                     End If
                                 ElseIf 0 < dtBook.Select("問題コード = '" & typHis.sDaimonNo & "'").Length Then
-                                    If 1 < iSetCont Then
+                                    If 1 < nQuestionCount Then
                                         If Not bDataChk Then
                                             MessageBox.Show("重複している問題があります。" & vbCrLf & "重複していない問題のみ追加します。", "メッセージ", MessageBoxButton.OK, MessageBoxImage.Exclamation)
                                             bDataChk = True

@@ -31,7 +31,7 @@ Partial Public Class MainWindow
             objTV.AllowDrop = True
 
             Dim tvTemp As C1TreeView = TryCast(sender, C1TreeView)
-            If DirectCast(tvTemp.GetNode(e.GetPosition(Me)), C1TreeViewItem).Header.ToString = "" Then
+            If tvTemp.GetNode(e.GetPosition(Me)).Header.ToString = "" Then
             Else
                 tvTemp.GetNode(e.GetPosition(Me)).IsSelected = True
             End If
@@ -76,7 +76,7 @@ Partial Public Class MainWindow
                 ' A non-string header means a rename is in progress, and then focus stays on that
                 ' item instead of moving the selection.
                 If DirectCast(tv.SelectedItem, C1.WPF.C1TreeViewItem).Header.GetType Is Type.GetType("System.String") Then
-                    If DirectCast(tv.GetNode(e.GetPosition(Me)), C1TreeViewItem).Header.ToString = "" Then
+                    If tv.GetNode(e.GetPosition(Me)).Header.ToString = "" Then
                     Else
                         tv.GetNode(e.GetPosition(Me)).IsSelected = True
                     End If
@@ -213,10 +213,10 @@ Partial Public Class MainWindow
 
             '削除する項目を持つノードが空になってしまった場合には、親ノードも削除
             If oParentItem IsNot Nothing AndAlso oParentItem.Items.Count <= 0 Then
-                DirectCast(oParentItem, C1TreeViewItem).ParentCollection.Remove(oParentItem)
+                oParentItem.ParentCollection.Remove(oParentItem)
             End If
             If tnItem IsNot Nothing AndAlso tnItem.Items.Count <= 0 Then
-                DirectCast(tnItem, C1TreeViewItem).ParentCollection.Remove(tnItem)
+                tnItem.ParentCollection.Remove(tnItem)
             End If
 
             If tv.Items.Count <= 0 Then
@@ -290,13 +290,13 @@ Partial Public Class MainWindow
                 ' A header with more than 10 commas selects the long layout (2004), any other the
                 ' short one (2003). The exported header has 15 commas, so files written by
                 ' ExportHistory always read back in the long layout.
-                Dim nGrace As Integer = CInt(IIf(10 < (sBuffer.Length - sBuffer.Replace(",", "").Length), 2004, 2003))
+                Dim nLayoutYear As Integer = CInt(IIf(10 < (sBuffer.Length - sBuffer.Replace(",", "").Length), 2004, 2003))
 
                 Do While True
                     sBuffer = oReader.readline()
                     If sBuffer Is Nothing Then Exit Do
 
-                    oData = GetHistoryData(sBuffer, nGrace)
+                    oData = GetHistoryData(sBuffer, nLayoutYear)
                     ' The fifth FileNo character must equal MY_SUBJECT_CODE, and subject V also
                     ' accepts K, L and S. And binds tighter than Or, so each V pair is tested
                     ' together. A FileNo shorter than five characters throws and ends the import.

@@ -21,7 +21,7 @@ Partial Public Class MainWindow
             End If
 
             Dim nSelectRow As Integer
-            Dim nRowIndexS As Integer, nRowIndexE As Integer
+            Dim nFileID As Integer, nDaimonID As Integer
 
             ' True when the tooltip still offers "make writable", i.e. the box is locked.
             rtxtKaniHyouji.IsReadOnly = btnLockKaniHyouji.ToolTip = TIPS_BTNLOCK
@@ -78,11 +78,11 @@ Partial Public Class MainWindow
             ' SelectedIndex is negative when no row is selected.
             If 0 <= nSelectRow Then
                 '問題ファイルの存在チェック
-                GetFileID(fgGrid, nSelectRow, nRowIndexS, nRowIndexE)
+                GetFileID(fgGrid, nSelectRow, nFileID, nDaimonID)
 
-                ' The preview is cleared only when both indexes are negative; one valid index is
-                ' enough to show it.
-                If nRowIndexS < 0 AndAlso nRowIndexE < 0 Then
+                ' The preview is cleared only when both IDs are negative; one valid ID is enough
+                ' to show it.
+                If nFileID < 0 AndAlso nDaimonID < 0 Then
                     'プレビュー表示をクリアする
                     ClearPreview()
                     Exit Try
@@ -107,7 +107,7 @@ Partial Public Class MainWindow
                 Dim bExist_WpAnsApp = OpenWpFile(False, fgGrid, True, True) AndAlso GetStringFromGrid(fgGrid, nSelectRow, "解答") = pv_sKaitouExist
                 Dim bExist_InfoApp = OpenFileInfo(fgGrid, True)
 
-                ShowPreview(nRowIndexS, nRowIndexE)
+                ShowPreview(nFileID, nDaimonID)
 
                 ' CInt throws on a non-numeric 年度; the handler below then shows the error after
                 ' the preview has already been updated.

@@ -20,7 +20,7 @@ Partial Public Class MainWindow
 
     'チェックされた問題をテストトレイに取り込み
     Private Sub CopyToWel()
-        Dim bHenshuAri As Boolean = False
+        Dim bHenshuNashi As Boolean = False
         Dim bOpenError As Boolean = False
         Dim sMsg As String
         Try
@@ -41,22 +41,22 @@ Partial Public Class MainWindow
                             bOpenError = True
                         End If
                     Else
-                        bHenshuAri = True
+                        bHenshuNashi = True
                     End If
                 End If
             Next aRow
             Me.Cursor = Nothing
             ' No message is shown when every checked row was handled. One combined message covers
             ' each mix of the two failure kinds.
-            If bHenshuAri = True And bOpenError = False Then
+            If bHenshuNashi = True And bOpenError = False Then
                 ' 編集なしがある場合
                 sMsg = "編集なしの問題が含まれています。" & vbCrLf & "これをテストトレイに入れられませんでした。"
                 MessageBox.Show(sMsg, "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
-            ElseIf bHenshuAri = False And bOpenError = True Then
+            ElseIf bHenshuNashi = False And bOpenError = True Then
                 ' エラーがある場合
                 sMsg = "ワープロファイルが参照先にない問題が含まれています。" & vbCrLf & "これをテストトレイに入れられませんでした。"
                 MessageBox.Show(sMsg, "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
-            ElseIf bHenshuAri = True And bOpenError = True Then
+            ElseIf bHenshuNashi = True And bOpenError = True Then
                 ' 編集なし＆エラーがある場合
                 sMsg = "ワープロファイルが参照先にない問題や編集なしの問題が含まれています。" & vbCrLf & "これをテストトレイに入れられませんでした。"
                 MessageBox.Show(sMsg, "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
@@ -142,7 +142,7 @@ Partial Public Class MainWindow
     ''' <returns></returns>
     Public Function ExportResult(sFilePath As String) As String
 
-        Dim pv_sErrMsg As String = ""
+        Dim sErrMsg As String = ""
         Dim sWork As String = ""
 
         Try
@@ -201,10 +201,10 @@ Partial Public Class MainWindow
         Catch ex As Exception
             ' Errors are returned as "number:description". An empty return value means the export
             ' succeeded.
-            pv_sErrMsg = Err.Number & ":" & Err.Description
+            sErrMsg = Err.Number & ":" & Err.Description
         Finally
             Me.Cursor = Nothing
-            ExportResult = pv_sErrMsg
+            ExportResult = sErrMsg
         End Try
     End Function
 
