@@ -23,9 +23,9 @@ Partial Public Class MainWindow
                     ' Single quotes are doubled so a name like a'b becomes the literal 'a''b' and
                     ' cannot end the string early.
                     Dim sSQL As String = "SELECT Hint FROM BunruiIndex WHERE BunruiName2 = '" & lboxJKSyoubunrui.SelectedItem.ToString().Replace("'", "''") & "'"
-                    Using administer As New OleDbDataAdapter(sSQL, conn)
+                    Using adapter As New OleDbDataAdapter(sSQL, conn)
                         Dim set1 As New DataSet
-                        administer.Fill(set1)
+                        adapter.Fill(set1)
                         Dim strHint As String = set1.Tables(0).Rows(0).Item(0).ToString
 
                         If strHint <> "" Then
@@ -228,9 +228,9 @@ Partial Public Class MainWindow
             Using conn As New OleDbConnection
                 conn.ConnectionString = Lanrimex.mdlCommon2.CreateDBConnStr()
 
-                Using administer As New OleDbDataAdapter(sSQL, conn)
+                Using adapter As New OleDbDataAdapter(sSQL, conn)
                     Dim set1 As New DataSet
-                    administer.Fill(set1)
+                    adapter.Fill(set1)
                     With set1.Tables(0)
                         If 0 < .Rows.Count Then
                             strRet = If(.Rows(0)(0).ToString, "")
@@ -313,9 +313,9 @@ Partial Public Class MainWindow
             Using conn As New OleDbConnection
                 conn.ConnectionString = Lanrimex.mdlCommon2.CreateDBConnStr()
 
-                Using administer As New OleDbDataAdapter(sSQL, conn)
+                Using adapter As New OleDbDataAdapter(sSQL, conn)
                     Dim set1 As New DataSet
-                    administer.Fill(set1)
+                    adapter.Fill(set1)
 
                     nRec = set1.Tables(0).Rows.Count
                     lboxJK.Items.Clear()
@@ -383,9 +383,9 @@ Partial Public Class MainWindow
                     ' Items of this list are read through Content, so they must be objects with a
                     ' Content property, unlike the plain strings of lboxJKSyoubunrui.
                     Dim sSQL As String = "SELECT Hint FROM BunruiIndex WHERE BunruiName2 = '" & lboxJKNewMondai.SelectedItem.Content.ToString().Replace("'", "''") & "'"
-                    Using administer As New OleDbDataAdapter(sSQL, conn)
+                    Using adapter As New OleDbDataAdapter(sSQL, conn)
                         Dim set1 As New DataSet
-                        administer.Fill(set1)
+                        adapter.Fill(set1)
                         Dim strHint As String = set1.Tables(0).Rows(0).Item(0).ToString
 
                         If strHint <> "" Then
