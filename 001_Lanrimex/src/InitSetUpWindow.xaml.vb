@@ -175,8 +175,8 @@ Public Class InitSetUpWindow
                                                 Return
                                             End If
                                         End Try
+                                        regKey.Close()
                                     End If
-                                    regKey.Close()
                                 End Using
                                 baseKey.Close()
                             End Using
@@ -307,6 +307,7 @@ Public Class InitSetUpWindow
     End Sub
     Private Sub btnBack_Click(sender As Object, e As RoutedEventArgs) Handles btnBack.Click
         pv_nPanelNum -= 1
+        If LanrimexSettings.Instance.userLevelWindows.ToLower <> "admin".ToLower AndAlso pv_nPanelNum = 5 Then pv_nPanelNum -= 1
         PanelControl()
     End Sub
 
