@@ -78,8 +78,8 @@ Public Class JKOptionWindow
 
             ' Connectors and the space before "-" appear only for non-empty parts. Example: "a",
             ' empty, "c" and NOT d with AND gives "a" AND "c" -d.
-            sResult = sJK1 & IIf("" <> sJK2, IIf(optAND.IsChecked, " AND ", " OR ") & sJK2, "") _
-                    & IIf("" <> sJK3, IIf(optAND.IsChecked, " AND ", " OR ") & sJK3, "") _
+            sResult = sJK1 & IIf("" <> sJK2, IIf("" <> sJK1, IIf(optAND.IsChecked, " AND ", " OR "), "") & sJK2, "") _
+                    & IIf("" <> sJK3, IIf("" <> sJK1 Or "" <> sJK2, IIf(optAND.IsChecked, " AND ", " OR "), "") & sJK3, "") _
                     & IIf("" <> sNOT, IIf("" <> sJK1 Or "" <> sJK2 Or "" <> sJK3, " ", "") & "-" & sNOT, "")
 
             pv_bWindowClose = True
