@@ -168,6 +168,7 @@ Partial Public Class MainWindow
 						.FontFamily = rtxtKaniHyouji.FontFamily
 						.FontSize = rtxtKaniHyouji.FontSize
 						.FontStyle = rtxtKaniHyouji.FontStyle
+						.FontWeight = rtxtKaniHyouji.FontWeight
 					End With
 					.Select(0, 0)
 
