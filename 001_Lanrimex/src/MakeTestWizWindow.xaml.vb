@@ -492,13 +492,14 @@ Public Class MakeTestWizWindow
                     ''問題pdfの場所と名前
                     sDocFilePath = GetFilePath(nCol, nDaimonID, False)
                     ' A missing question file stops the whole build at this row, and rows already
-                    ' pasted stay in the open document.
+                    ' pasted stay in the open document, which is then shown.
                     If sDocFilePath = "" Then
                         sender.Cursor = Nothing
                         sender.IsEnabled = True
                         Me.Cursor = Nothing
 
                         MessageBox.Show("ドキュメントファイルが存在しません。", "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
+                        If LanrimexUserSettings.Instance.initDocApp.ToLower = "Word".ToLower Then oWordDoc.Visible = True
                         Exit Sub
                     End If
                     If Dir(sDocFilePath) = "" Then
@@ -507,6 +508,7 @@ Public Class MakeTestWizWindow
                         Me.Cursor = Nothing
 
                         MessageBox.Show("ドキュメントファイルが存在しません。", "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
+                        If LanrimexUserSettings.Instance.initDocApp.ToLower = "Word".ToLower Then oWordDoc.Visible = True
                         Exit Sub
                     End If
 
@@ -572,6 +574,7 @@ Public Class MakeTestWizWindow
                         sender.IsEnabled = True
                         Me.Cursor = Nothing
                         MessageBox.Show("ドキュメントファイルが存在しません。", "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
+                        If LanrimexUserSettings.Instance.initDocApp.ToLower = "Word".ToLower Then oWordDoc.Visible = True
                         Exit Sub
                     End If
                     If Dir(sDocFilePath) = "" Then
@@ -579,6 +582,7 @@ Public Class MakeTestWizWindow
                         sender.IsEnabled = True
                         Me.Cursor = Nothing
                         MessageBox.Show("ドキュメントファイルが存在しません。", "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
+                        If LanrimexUserSettings.Instance.initDocApp.ToLower = "Word".ToLower Then oWordDoc.Visible = True
                         Exit Sub
                     End If
 
@@ -622,6 +626,7 @@ Public Class MakeTestWizWindow
                         sender.IsEnabled = True
                         Me.Cursor = Nothing
                         MessageBox.Show("ドキュメントファイルが存在しません。", "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
+                        If LanrimexUserSettings.Instance.initDocApp.ToLower = "Word".ToLower Then oWordDoc.Visible = True
                         Exit Sub
                     End If
                     If Dir(sDocFilePath) = "" Then
@@ -629,6 +634,7 @@ Public Class MakeTestWizWindow
                         sender.IsEnabled = True
                         Me.Cursor = Nothing
                         MessageBox.Show("ドキュメントファイルが存在しません。", "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
+                        If LanrimexUserSettings.Instance.initDocApp.ToLower = "Word".ToLower Then oWordDoc.Visible = True
                         Exit Sub
                     End If
 
@@ -703,7 +709,8 @@ Public Class MakeTestWizWindow
         Catch ex As Exception
             ' Closes the documents and quits the application, so the partly built test does not
             ' stay open.
-            If LanrimexUserSettings.Instance.initDocApp.ToLower = "Word".ToLower Then
+            If oWordDoc Is Nothing Then
+            ElseIf LanrimexUserSettings.Instance.initDocApp.ToLower = "Word".ToLower Then
                 oWordDoc.Documents.Close()
                 oWordDoc.Application.Quit()
                 oWordDoc = Nothing
@@ -1089,8 +1096,8 @@ Public Class MakeTestWizWindow
                     Catch
                         If nFlg = 0 Then
                             ''解答をジャンプする
-                            oWordDoc.Selection.Goto(wdGoToBookmark, , , BOOKMARK_ANS(0))
                             oWordDoc.Selection.Goto(What:=wdGoToStartOfDocument)
+                            oWordDoc.Selection.Goto(wdGoToBookmark, , , BOOKMARK_ANS(0))
                         Else
                             Try
                                 ''jump to the word 【解答】
@@ -1375,6 +1382,7 @@ Public Class MakeTestWizWindow
                         ''カウントアップ
                         nTestKey += 1
                         sResult = AddTestLogIndex(History, sErrMsg)
+                        If "" <> sResult Then Exit Function
                     Next
                 End If
             End If
