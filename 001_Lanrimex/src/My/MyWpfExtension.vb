@@ -101,7 +101,11 @@ Namespace My
                     ' already in place. Hashtable.Add throws on a duplicate key, and the check
                     ' above decides which exception a repeated type gets.
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     Return instance
                 End If
