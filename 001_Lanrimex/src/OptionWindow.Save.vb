@@ -249,7 +249,7 @@ Partial Public Class OptionWindow
                         ' Only years whose folder text differs from dataDir(n) are touched. A
                         ' non-empty folder checks the year and an empty one unchecks it. For
                         ' example, a 2005 folder cleared to "" sets chk2005 to False. This runs
-                        ' after the "no year selected" check, so its result is not checked again.
+                        ' after the "no year selected" check, so its result is checked again below.
                         If txtDir2019.Text.Trim.ToLower <> .dataDir(19) Then
                             chk2019.IsChecked = txtDir2019.Text.Trim <> ""
                         End If
@@ -309,6 +309,20 @@ Partial Public Class OptionWindow
                         End If
                         If txtDir2000.Text.Trim.ToLower <> .dataDir(0) Then
                             chk2000.IsChecked = txtDir2000.Text.Trim <> ""
+                        End If
+
+                        If (Not chk2019.IsChecked) And (Not chk2018.IsChecked) And (Not chk2017.IsChecked) And (Not chk2016.IsChecked) And
+                            (Not chk2015.IsChecked) And (Not chk2014.IsChecked) And (Not chk2013.IsChecked) And (Not chk2012.IsChecked) And
+                            (Not chk2011.IsChecked) And (Not chk2010.IsChecked) And (Not chk2009.IsChecked) And (Not chk2008.IsChecked) And
+                            (Not chk2007.IsChecked) And (Not chk2006.IsChecked) And (Not chk2005.IsChecked) And (Not chk2004.IsChecked) And
+                            (Not chk2003.IsChecked) And (Not chk2002.IsChecked) And (Not chk2001.IsChecked) And (Not chk2000.IsChecked) Then
+                            TabCtrOption.SelectedIndex = 0
+                            sender.Cursor = Nothing
+                            sender.IsEnabled = True
+                            Me.Cursor = Nothing
+                            MessageBox.Show("検索対象とする年度が選択されていません。" & vbCrLf & _
+                                            "いずれかの年度にチェックを入れてください。", "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
+                            Exit Sub
                         End If
                     End If
 
