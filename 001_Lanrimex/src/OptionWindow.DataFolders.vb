@@ -254,9 +254,9 @@ Partial Public Class OptionWindow
                     If System.IO.File.Exists(s) = False Then
                         Exit Sub
                     End If
-                    Dim sExt As String = System.IO.Path.GetExtension(s)
-                    ' The extension test is case-sensitive, so "SAMPLE.DOT" falls into the Else
-                    ' branch. A template for the other word processor is skipped without ending
+                    Dim sExt As String = System.IO.Path.GetExtension(s).ToLower
+                    ' The extension test ignores case, so "SAMPLE.DOT" is treated as ".dot".
+                    ' A template for the other word processor is skipped without ending
                     ' the loop.
                     If sExt = ".dot" OrElse sExt = ".dotx" Then
                         If rdoWord.IsChecked Then

@@ -1360,16 +1360,16 @@ Err_mdlCommon2_GetFileNo:                                                     ' 
         Do While sStr <> ""
             If Not IsNothing(sWpApp) Then
                 If sWpApp.ToLower = "Word".ToLower Then
-                    If IO.Path.GetExtension(sStr) = ".dot" Or IO.Path.GetExtension(sStr) = ".dotx" Then
+                    If IO.Path.GetExtension(sStr).ToLower = ".dot" Or IO.Path.GetExtension(sStr).ToLower = ".dotx" Then
                         lboxSelectFormat.Items.Add(sStr)
                     End If
                 Else
-                    If IO.Path.GetExtension(sStr) = ".jtt" Or IO.Path.GetExtension(sStr) = ".jttc" Then
+                    If IO.Path.GetExtension(sStr).ToLower = ".jtt" Or IO.Path.GetExtension(sStr).ToLower = ".jttc" Then
                         lboxSelectFormat.Items.Add(sStr)
                     End If
                 End If
             Else
-                If IO.Path.GetExtension(sStr) = ".dot" Or IO.Path.GetExtension(sStr) = ".dotx" Then
+                If IO.Path.GetExtension(sStr).ToLower = ".dot" Or IO.Path.GetExtension(sStr).ToLower = ".dotx" Then
                     lboxSelectFormat.Items.Add(sStr)
                 End If
             End If
