@@ -348,15 +348,19 @@ CompDBTrans:    'DB更新のスキップ
                                 updateedcn.Close()
 
                                 'ファイルの入れ替え処理
+                                ' Swap order matters. The master is renamed first so its name
+                                ' is free for the update file, and the timestamped copy is
+                                ' deleted last. A rename failure puts the master back under
+                                ' its own name and is reported; a failed delete is ignored.
+                                Dim renstr As String = strMasterFilePath & "_" & Format(Now, "yyyyMMddHHmmss")
+                                Rename(strMasterFilePath, renstr)
                                 Try
-                                    ' Swap order matters. The master is renamed first so its name
-                                    ' is free for the update file, and the timestamped copy is
-                                    ' deleted last. Any failure is swallowed; if it stops after
-                                    ' the first Rename, the master stays only under the
-                                    ' timestamped name.
-                                    Dim renstr As String = strMasterFilePath & "_" & Format(Now, "yyyyMMddHHmmss")
-                                    Rename(strMasterFilePath, renstr)
                                     Rename(strUpdateLogFilePath, strMasterFilePath)
+                                Catch ex As Exception
+                                    Rename(renstr, strMasterFilePath)
+                                    Throw
+                                End Try
+                                Try
                                     Kill(renstr)
                                 Catch ex As Exception
 
