@@ -373,6 +373,7 @@ Partial Public Class MainWindow
         Me.txtBunrui8.Text = ""
         Me.txtBikou.Text = ""
         Me.txtMemo.Text = ""
+        Me.txtSourceText.Text = ""
 
     End Sub
     '----
