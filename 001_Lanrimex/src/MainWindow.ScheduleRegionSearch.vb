@@ -531,7 +531,7 @@ Partial Public Class MainWindow
             ' Single quotes in the area name are doubled so the name stays one SQL string literal.
             ' PrefCode 99 is excluded here as in the other prefecture lists.
             sSQL = "SELECT PrefName FROM PrefIndex" & _
-                   " WHERE AreaName = '" & Replace(cboJKchiiki.Text, "'", "''") & "'" & _
+                   " WHERE AreaName = '" & Replace(If(cboJKchiiki.SelectedItem Is Nothing, "", cboJKchiiki.SelectedItem.ToString), "'", "''") & "'" & _
                    " AND PrefCode<>99 " & _
                    " ORDER BY PrefCode"
             Call SetJKComboBox(sSQL, cboJKTodoufuken)
