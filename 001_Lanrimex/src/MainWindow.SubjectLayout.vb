@@ -46,9 +46,9 @@ Partial Public Class MainWindow
                 Me.rdoKamoku_7.Visibility = Windows.Visibility.Hidden
                 '' 科目選択グループボックスの高さ
                 Me.gboxSelectKamoku.Height = Me.gboxSelectKamoku.Height * 2 / 3
-                ' Taken from gboxKamoku, not gboxSelectKamoku, and read before the branch below;
-                ' for V that branch reads gboxKamoku.Height again unchanged.
-                Dim dH As Double = Me.gboxKamoku.Height / 3
+                ' Half of the new gboxSelectKamoku height equals the third removed from it above;
+                ' the controls below move up by that freed space.
+                Dim dH As Double = Me.gboxSelectKamoku.Height / 2
                 '' 新・旧課程の　ラベルの位置を調整
                 Canvas.SetTop(Me.lblJKMondaiNaiyouTips, Canvas.GetTop(Me.lblJKMondaiNaiyouTips) - dH)
                 '' 新・旧課程の　大分類　ラベルの位置を調整
