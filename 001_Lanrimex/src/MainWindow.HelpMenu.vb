@@ -66,11 +66,15 @@ Partial Public Class MainWindow
                 psInfo.RedirectStandardOutput = True
                 ' ReadToEnd blocks until cmd closes its output. Each CR CR LF in the output
                 ' collapses to a single LF.
-                txt &= System.Diagnostics.Process.Start(psInfo).StandardOutput.ReadToEnd().Replace(vbCr & vbCrLf, vbLf)
+                Using p1 As System.Diagnostics.Process = System.Diagnostics.Process.Start(psInfo)
+                    txt &= p1.StandardOutput.ReadToEnd().Replace(vbCr & vbCrLf, vbLf)
+                End Using
                 ' v4 keeps its version one level deeper, under Full, which the loop above does not
                 ' reach. It is queried on its own.
                 psInfo.Arguments = "/C reg query ""HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Full"" | find "" Version"""
-                txt &= System.Diagnostics.Process.Start(psInfo).StandardOutput.ReadToEnd().Replace(vbCr & vbCrLf, vbLf) & vbCrLf
+                Using p2 As System.Diagnostics.Process = System.Diagnostics.Process.Start(psInfo)
+                    txt &= p2.StandardOutput.ReadToEnd().Replace(vbCr & vbCrLf, vbLf) & vbCrLf
+                End Using
                 Using f3 As New System.IO.StreamWriter(fnam, True, System.Text.Encoding.GetEncoding("shift_jis"))
                     f3.Write(txt)
                 End Using
@@ -170,10 +174,12 @@ Partial Public Class MainWindow
                                 ' subkey's own values.
                                 regInfo &= "[HKLM\SOFTWARE\LANRILOR\LANRIMEX2019\" & strDDKey & "\INFO]" & vbCrLf
                                 Using regkeyDD As RegistryKey = regkeyHKLM.OpenSubKey("SOFTWARE\LANRILOR\LANRIMEX2019\" & strDDKey & "\INFO", RegistryKeyPermissionCheck.Default)
-                                    For Each strVName As String In regkeyDD.GetValueNames
-                                        regInfo &= strVName & "=" & regkeyDD.GetValue(strVName) & vbCrLf
-                                    Next
-                                    regkeyDD.Close()
+                                    If regkeyDD IsNot Nothing Then
+                                        For Each strVName As String In regkeyDD.GetValueNames
+                                            regInfo &= strVName & "=" & regkeyDD.GetValue(strVName) & vbCrLf
+                                        Next
+                                        regkeyDD.Close()
+                                    End If
                                 End Using
                                 regInfo &= "[HKLM\SOFTWARE\LANRILOR\LANRIMEX2019\" & strDDKey & "]" & vbCrLf
                                 Using regkeyDD As RegistryKey = regkeyHKLM.OpenSubKey("SOFTWARE\LANRILOR\LANRIMEX2019\" & strDDKey, RegistryKeyPermissionCheck.Default)
