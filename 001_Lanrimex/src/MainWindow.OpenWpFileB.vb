@@ -109,6 +109,7 @@ Partial Public Class MainWindow
                             oTemplateDoc.Selection.Goto(wdGoToBookmark, , , mdlCommon.BOOKMARK_DOC(nDaimonID - 1))
                         Catch ex As Exception
                             oTemplateDoc.ActiveWindow.Close()
+                            If Not appOffice.Visible Then appOffice.Quit(0)
                             appOffice = Nothing
                             MessageBox.Show("ブックマークが見つかりません。", "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
                             Exit Function
@@ -238,7 +239,7 @@ Partial Public Class MainWindow
                             Try
                                 .TaroLibrary.JumpBookmark(mdlCommon.BOOKMARK_DOC(nDaimonID - 1))
                             Catch ex As Exception
-                                ' Unlike the Word branch, a missing question bookmark here quits
+                                ' As in the Word branch, a missing question bookmark here quits
                                 ' the library and returns False.
                                 .TaroLibrary.Quit()
                                 MessageBox.Show("ブックマークが見つかりません。", "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
@@ -338,18 +339,23 @@ Partial Public Class MainWindow
                         End With
 
                     End If
+                    Clipboard.Clear()
                 End If
-                ' This also runs in existence-check mode, so the user's clipboard is cleared even
-                ' when nothing was copied.
-                Clipboard.Clear()
                 ret = True
             End If
 
         Catch ex As Exception
 
-            ' Only the Word reference is dropped; an Ichitaro instance is left open.
+            ' Only a hidden Word, started here, is quit; a Word the user has open and an Ichitaro
+            ' instance are left open.
             If LanrimexUserSettings.Instance.initDocApp.ToUpper = "WORD" Then
                 '***************Wordを開放
+                If appOffice IsNot Nothing Then
+                    Try
+                        If Not appOffice.Visible Then appOffice.Quit(0)
+                    Catch
+                    End Try
+                End If
                 appOffice = Nothing
             End If
             ' This compares the exact message text, so it only matches a Japanese-language
