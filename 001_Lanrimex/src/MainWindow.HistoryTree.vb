@@ -52,10 +52,10 @@ Partial Public Class MainWindow
     End Sub
     Private Sub tvHistory_QueryContinueDrag(sender As Object, e As QueryContinueDragEventArgs) Handles tvHistory.QueryContinueDrag
         Try
-            ' Releasing the left button cancels the drag and resets the press point, so moving
-            ' again does not restart it.
+            ' Releasing the left button drops the item and resets the press point, so moving
+            ' again does not restart the drag.
             If (e.KeyStates And DragDropKeyStates.LeftMouseButton) = 0 Then
-                e.Action = DragAction.Cancel
+                e.Action = DragAction.Drop
                 pv_pointDropDownInitial = Nothing
                 Dim objTV As C1TreeView = TryCast(sender, C1TreeView)
                 objTV.AllowDrop = False

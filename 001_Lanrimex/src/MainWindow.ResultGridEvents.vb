@@ -298,7 +298,7 @@ Partial Public Class MainWindow
     Private Sub fgResult_QueryContinueDrag(sender As Object, e As QueryContinueDragEventArgs) Handles fgResult.QueryContinueDrag
         Try
             If (e.KeyStates And DragDropKeyStates.LeftMouseButton) = 0 Then
-                e.Action = DragAction.Cancel
+                e.Action = DragAction.Drop
                 pv_pointDropDownInitial = New Point
                 TryCast(sender, C1FlexGrid).AllowDrop = False
             End If
