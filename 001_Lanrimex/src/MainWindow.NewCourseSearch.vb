@@ -30,10 +30,11 @@ Partial Public Class MainWindow
         ' IsChecked.Value needs the check box to hold True or False, not Nothing.
         Dim sBunrui() As String, sCode() As String, sSearchTree As String = "", bNOT As Boolean = chkJKNewMondaiNaiyouNot.IsChecked.Value
 
-        ' With no selection the first loaded row is searched. This needs the list to hold at least
-        ' one row.
+        ' With no selection the first loaded row is searched. With an empty list nothing is
+        ' searched.
         Select Case lboxJKNewMondai.SelectedItems.Count
             Case 0
+                If nJKNewBunruiListName Is Nothing OrElse nJKNewBunruiListName.Length = 0 Then Exit Sub
                 ReDim sBunrui(0)
                 ReDim sCode(0)
                 sBunrui(0) = nJKNewBunruiListName(0)
