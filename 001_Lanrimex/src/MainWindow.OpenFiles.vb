@@ -115,7 +115,8 @@ Partial Public Class MainWindow
 
                 ' When the year's data is not set up, every file button and edit menu is disabled
                 ' whatever the probes found.
-                If IsDataSetup(nYear) = False Then
+                Dim bDataSetup As Boolean = IsDataSetup(nYear)
+                If bDataSetup = False Then
                     btnMondai.IsEnabled = False
                     btnKaitou.IsEnabled = False
                     btnDispPDF.IsEnabled = False
@@ -173,8 +174,10 @@ Partial Public Class MainWindow
                     MenuEEditDoc.IsEnabled = bExist_WpAppAll
                 End If
 
-                ' This block runs for every year, whether or not the year's data is set up.
-                If fgGrid Is fgResult Then
+                ' This block runs only when the year's data is set up.
+                If bDataSetup = False Then
+                    ' The items were already set above.
+                ElseIf fgGrid Is fgResult Then
                     ContextMenuResult_TrayIn.IsEnabled = True
                     ContextMenuResult_CheckOn.IsEnabled = True
                     ContextMenuResult_CheckOff.IsEnabled = True
@@ -558,7 +561,7 @@ Partial Public Class MainWindow
                                        ByVal nRow As Integer, Optional ByVal bExistCheck As Boolean = False) As Boolean
 
         Dim bAns As Boolean = False
-        Dim retValue As Boolean = True
+        Dim retValue As Boolean = False
         Dim nSelectRow As Integer
         Dim sMondaiCode As String
         Dim nDaimon As Integer
