@@ -201,7 +201,7 @@ Err_mdlCommon2_RemakeSQL:
                     bFirst = True
                 End If
             Next
-            pb_sSQLstringWhere = pb_sSQLstringWhere & ")"
+            pb_sSQLstringWhere = pb_sSQLstringWhere & IIf(bFirst = True, "", "0") & ")"
         Else
             pb_sSQLstringWhere = "MainIndex.FileID <> 0"
         End If
@@ -767,8 +767,8 @@ Err_mdlCommon2_MakeJokenBunruiNew:
             If 0 < InStr(sFreeWord, "^", CompareMethod.Text) Then sFreeWord = Replace(sFreeWord, "^", "＾", 1, -1, CompareMethod.Text)         '  "^"処理
 
 
-        Else
-            If sPhrase Is Nothing Then
+        End If
+        If "" <> sExcludeL Or "" <> sExcludeR Then
                 sExcludeL = Replace(sExcludeL, "'", "’", 1, -1, CompareMethod.Text)                                '  シングルクォーテーションでの否定語句フレーズの左文字列を反転ダブルクォーテーションに変換
                 If 0 < InStr(sExcludeL, "[", CompareMethod.Text) Then sExcludeL = Replace(sExcludeL, "[", "[[]", 1, -1, CompareMethod.Text)        '  "["処理
                 If 0 < InStr(sExcludeL, "*", CompareMethod.Text) Then sExcludeL = Replace(sExcludeL, "*", "[*]", 1, -1, CompareMethod.Text)        '  "*"処理
@@ -792,7 +792,8 @@ Err_mdlCommon2_MakeJokenBunruiNew:
                 If 0 < InStr(sExcludeR, "%", CompareMethod.Text) Then sExcludeR = Replace(sExcludeR, "%", "[%]", 1, -1, CompareMethod.Text)        '  "%"処理
                 If 0 < InStr(sExcludeR, "_", CompareMethod.Text) Then sExcludeR = Replace(sExcludeR, "_", "[_]", 1, -1, CompareMethod.Text)        '  "_"処理
                 If 0 < InStr(sExcludeR, "^", CompareMethod.Text) Then sExcludeR = Replace(sExcludeR, "^", "＾", 1, -1, CompareMethod.Text)       '  "^"処理
-            Else
+        End If
+        If sFreeWord = "" AndAlso sPhrase IsNot Nothing Then
                 For nPhraseCountJ = LBound(sPhrase) To UBound(sPhrase)
                     sPhrase(nPhraseCountJ) = Replace(sPhrase(nPhraseCountJ), "'", "’", 1, -1, CompareMethod.Text)                                '  シングルクォーテーションでの検索文字列を反転ダブルクォーテーションに変換
                     If 0 < InStr(sPhrase(nPhraseCountJ), "[", CompareMethod.Text) Then sPhrase(nPhraseCountJ) = Replace(sPhrase(nPhraseCountJ), "[", "[[]", 1, -1, CompareMethod.Text)        '  "["処理
@@ -806,8 +807,6 @@ Err_mdlCommon2_MakeJokenBunruiNew:
                     If 0 < InStr(sPhrase(nPhraseCountJ), "_", CompareMethod.Text) Then sPhrase(nPhraseCountJ) = Replace(sPhrase(nPhraseCountJ), "_", "[_]", 1, -1, CompareMethod.Text)        '  "_"処理
                     If 0 < InStr(sPhrase(nPhraseCountJ), "^", CompareMethod.Text) Then sPhrase(nPhraseCountJ) = Replace(sPhrase(nPhraseCountJ), "^", "＾", 1, -1, CompareMethod.Text)        '  "^"処理
                 Next nPhraseCountJ
-            End If
-
         End If
 
 
@@ -956,7 +955,7 @@ Err_mdlCommon2_MakeJokenBunruiNew:
                                 pb_sSQLstringWhere = pb_sSQLstringWhere & "MainIndex.ExamText LIKE '%[!0-9A-Za-z_]" & sExcludeL & "[!0-9A-Za-z_]%'"
                                 pb_sSQLstringWhere = pb_sSQLstringWhere & ")"
                             ElseIf "" <> sExcludeR Then
-                                pb_sSQLstringWhere = pb_sSQLstringWhere & " AND NOT ("
+                                pb_sSQLstringWhere = pb_sSQLstringWhere & "NOT ("
                                 pb_sSQLstringWhere = pb_sSQLstringWhere & "MainIndex.ExamText = '" & sExcludeR & "' OR "
                                 pb_sSQLstringWhere = pb_sSQLstringWhere & "MainIndex.ExamText LIKE '%[!0-9A-Za-z_]" & sExcludeR & "' OR "
                                 pb_sSQLstringWhere = pb_sSQLstringWhere & "MainIndex.ExamText LIKE '" & sExcludeR & "[!0-9A-Za-z_]%' OR "
@@ -969,7 +968,7 @@ Err_mdlCommon2_MakeJokenBunruiNew:
                                 pb_sSQLstringWhere = pb_sSQLstringWhere & "MainIndex.ExamText LIKE '%" & sExcludeL & "%'"
                                 pb_sSQLstringWhere = pb_sSQLstringWhere & ")"
                             ElseIf "" <> sExcludeR Then
-                                pb_sSQLstringWhere = pb_sSQLstringWhere & " AND NOT ("
+                                pb_sSQLstringWhere = pb_sSQLstringWhere & "NOT ("
                                 pb_sSQLstringWhere = pb_sSQLstringWhere & "MainIndex.ExamText LIKE '%" & sExcludeR & "%'"
                                 pb_sSQLstringWhere = pb_sSQLstringWhere & ")"
                             End If
@@ -2093,7 +2092,7 @@ Err_mdlCommon_IsWebUpdateExecute:                                               
                         sSQL = sSQL & "'" & Replace(.Rows(nNum).Item("ExtraMemo"), "'", "''", 1, -1, CompareMethod.Text) & "',"
                         sSQL = sSQL & "" & .Rows(nNum).Item("UserFlag") & ","
                         sSQL = sSQL & "Null,"
-                        sSQL = sSQL & "" & .Rows(nNum).Item("UpdateVer") & ","
+                        sSQL = sSQL & "" & IIf("" & .Rows(nNum).Item("UpdateVer") = "", "Null", .Rows(nNum).Item("UpdateVer")) & ","
                         sSQL = sSQL & "" & IIf("" & .Rows(nNum).Item("CommonNo") = "", "Null", "'" & Replace("" & .Rows(nNum).Item("CommonNo"), "'", "''", 1, -1, CompareMethod.Text) & "'") & ","
                         sSQL = sSQL & "" & IIf("" & .Rows(nNum).Item("SourceText") = "", "Null", "'" & Replace("" & .Rows(nNum).Item("SourceText"), "'", "''", 1, -1, CompareMethod.Text) & "'")
                         sSQL = sSQL & ")"
@@ -2157,6 +2156,7 @@ Err_mdlCommon_IsWebUpdateExecute:                                               
                 pro.Close()
             Else
                 MessageBox.Show(System.Reflection.MethodBase.GetCurrentMethod().Name & "#" & Err.Number & vbCrLf & Err.Description, "エラー", MessageBoxButton.OK, MessageBoxImage.Error)
+                fnUpdateMasterMDB = sErr
                 Exit Function
             End If
         End Try

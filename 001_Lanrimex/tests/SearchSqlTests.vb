@@ -41,7 +41,7 @@ Public Class SearchSqlTests
         LanrimexUserSettings.Instance.columnsOrderResult = "0123456789ABCDEFGHIJKL"
     End Sub
 
-    ' 自由語句の ' と LIKE の記号はそのままでは SQL に入らない。本文の語句はスペースで分けて全部を含むもの
+    ' 自由語句と除外語句の ' と LIKE の記号はそのままでは SQL に入らない。本文の語句はスペースで分けて全部を含むもの
     <Fact>
     Public Sub FreeWordsAreEscapedAndSplit()
         SearchYears(2019)
@@ -51,6 +51,9 @@ Public Class SearchSqlTests
         pb_sSQLstringWhere = ""
         MakeJokenWord(3, "力 速度")
         Assert.Equal("(MainIndex.ExamText LIKE '%力%' AND MainIndex.ExamText LIKE '%速度%')", pb_sSQLstringWhere)
+        pb_sSQLstringWhere = ""
+        MakeJokenWord(3, """a b""", Nothing, Nothing, "c'd")
+        Assert.Equal("(MainIndex.ExamText LIKE '%a b%') AND NOT (MainIndex.ExamText LIKE '%c’d%')", pb_sSQLstringWhere)
     End Sub
 
     ' 分類を複数選ぶと OR でまとめ、NOT はまとめた全体にかかる。大分類（下３桁が 000）は先頭１桁で比べる
