@@ -77,7 +77,8 @@ Public Class clsBoot
                 'アプリケーションを実行する
                 app.InitializeComponent()
                 app.Run()
-            Catch
+            Catch ex As Exception
+                MessageBox.Show(System.Reflection.MethodBase.GetCurrentMethod.Name & "#" & Err.Number & vbCrLf & Err.Description, "エラー", MessageBoxButton.OK, MessageBoxImage.Error)
             End Try
             ' A Mutex can only be released by the thread that acquired it. Run returns on this
             ' same STA thread.
