@@ -193,8 +193,7 @@ Partial Public Class MainWindow
     Private Sub cboJKKanaGyou_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles cboJKKanaGyou.SelectionChanged
         Try
             ' Single quotes are doubled because the text is placed inside a SQL string literal.
-            Dim sGyou As String = If(cboJKKanaGyou.SelectedItem Is Nothing, "", cboJKKanaGyou.SelectedItem.ToString())
-            Dim sSQL As String = "SELECT AiueoName FROM AiueoIndex WHERE GyouName = '" & Replace(sGyou, "'", "''") & "' ORDER BY AiueoCode"
+            Dim sSQL As String = "SELECT AiueoName FROM AiueoIndex WHERE GyouName = '" & Replace(If(cboJKKanaGyou.SelectedItem Is Nothing, "", cboJKKanaGyou.SelectedItem.ToString), "'", "''") & "' ORDER BY AiueoCode"
             SetJKComboBox(sSQL, cboJKKana)
             ' The kana box is cleared so a kana from the previous row cannot be combined with the
             ' new row in JKDaigaku(False).
