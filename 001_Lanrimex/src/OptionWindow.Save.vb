@@ -123,29 +123,7 @@ Partial Public Class OptionWindow
             End If
 
             '検索対象年度の設定チェック
-            If (Not chk2019.IsChecked) And
-                (Not chk2018.IsChecked) And
-                (Not chk2017.IsChecked) And
-                (Not chk2016.IsChecked) And
-                (Not chk2015.IsChecked) And
-                (Not chk2014.IsChecked) And
-                (Not chk2013.IsChecked) And
-                (Not chk2012.IsChecked) And
-                (Not chk2011.IsChecked) And
-                (Not chk2010.IsChecked) And
-                (Not chk2009.IsChecked) And
-                (Not chk2008.IsChecked) And
-                (Not chk2007.IsChecked) And
-                (Not chk2006.IsChecked) And
-                (Not chk2005.IsChecked) And
-                (Not chk2004.IsChecked) And
-                (Not chk2003.IsChecked) And
-                (Not chk2002.IsChecked) And
-                (Not chk2001.IsChecked) And
-                (Not chk2000.IsChecked) Then
-                ' IsChecked is Nullable(Of Boolean). A box left as Nothing makes this whole And
-                ' chain Nothing or False, so the error appears only when every year box is
-                ' definitely unchecked.
+            If NoYearChecked() Then
                 TabCtrOption.SelectedIndex = 0
                 sender.Cursor = Nothing
                 sender.IsEnabled = True
@@ -311,11 +289,7 @@ Partial Public Class OptionWindow
                             chk2000.IsChecked = txtDir2000.Text.Trim <> ""
                         End If
 
-                        If (Not chk2019.IsChecked) And (Not chk2018.IsChecked) And (Not chk2017.IsChecked) And (Not chk2016.IsChecked) And
-                            (Not chk2015.IsChecked) And (Not chk2014.IsChecked) And (Not chk2013.IsChecked) And (Not chk2012.IsChecked) And
-                            (Not chk2011.IsChecked) And (Not chk2010.IsChecked) And (Not chk2009.IsChecked) And (Not chk2008.IsChecked) And
-                            (Not chk2007.IsChecked) And (Not chk2006.IsChecked) And (Not chk2005.IsChecked) And (Not chk2004.IsChecked) And
-                            (Not chk2003.IsChecked) And (Not chk2002.IsChecked) And (Not chk2001.IsChecked) And (Not chk2000.IsChecked) Then
+                        If NoYearChecked() Then
                             TabCtrOption.SelectedIndex = 0
                             sender.Cursor = Nothing
                             sender.IsEnabled = True
@@ -404,6 +378,33 @@ Partial Public Class OptionWindow
         End Try
 
     End Sub
+
+    ''' <summary>
+    ''' IsChecked is Nullable(Of Boolean). A box left as Nothing makes this whole And chain
+    ''' Nothing or False, so the result is True only when every year box is definitely unchecked.
+    ''' </summary>
+    Private Function NoYearChecked() As Boolean?
+        Return (Not chk2019.IsChecked) And
+            (Not chk2018.IsChecked) And
+            (Not chk2017.IsChecked) And
+            (Not chk2016.IsChecked) And
+            (Not chk2015.IsChecked) And
+            (Not chk2014.IsChecked) And
+            (Not chk2013.IsChecked) And
+            (Not chk2012.IsChecked) And
+            (Not chk2011.IsChecked) And
+            (Not chk2010.IsChecked) And
+            (Not chk2009.IsChecked) And
+            (Not chk2008.IsChecked) And
+            (Not chk2007.IsChecked) And
+            (Not chk2006.IsChecked) And
+            (Not chk2005.IsChecked) And
+            (Not chk2004.IsChecked) And
+            (Not chk2003.IsChecked) And
+            (Not chk2002.IsChecked) And
+            (Not chk2001.IsChecked) And
+            (Not chk2000.IsChecked)
+    End Function
 #End Region
 
 End Class
