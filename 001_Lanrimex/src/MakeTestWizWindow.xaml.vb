@@ -492,14 +492,13 @@ Public Class MakeTestWizWindow
                     ''問題pdfの場所と名前
                     sDocFilePath = GetFilePath(nCol, nDaimonID, False)
                     ' A missing question file stops the whole build at this row, and rows already
-                    ' pasted stay in the open document, which is then shown.
+                    ' pasted stay in the open document, which Finally shows.
                     If sDocFilePath = "" Then
                         sender.Cursor = Nothing
                         sender.IsEnabled = True
                         Me.Cursor = Nothing
 
                         MessageBox.Show("ドキュメントファイルが存在しません。", "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
-                        If LanrimexUserSettings.Instance.initDocApp.ToLower = "Word".ToLower Then oWordDoc.Visible = True
                         Exit Sub
                     End If
                     If Dir(sDocFilePath) = "" Then
@@ -508,7 +507,6 @@ Public Class MakeTestWizWindow
                         Me.Cursor = Nothing
 
                         MessageBox.Show("ドキュメントファイルが存在しません。", "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
-                        If LanrimexUserSettings.Instance.initDocApp.ToLower = "Word".ToLower Then oWordDoc.Visible = True
                         Exit Sub
                     End If
 
@@ -574,7 +572,6 @@ Public Class MakeTestWizWindow
                         sender.IsEnabled = True
                         Me.Cursor = Nothing
                         MessageBox.Show("ドキュメントファイルが存在しません。", "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
-                        If LanrimexUserSettings.Instance.initDocApp.ToLower = "Word".ToLower Then oWordDoc.Visible = True
                         Exit Sub
                     End If
                     If Dir(sDocFilePath) = "" Then
@@ -582,7 +579,6 @@ Public Class MakeTestWizWindow
                         sender.IsEnabled = True
                         Me.Cursor = Nothing
                         MessageBox.Show("ドキュメントファイルが存在しません。", "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
-                        If LanrimexUserSettings.Instance.initDocApp.ToLower = "Word".ToLower Then oWordDoc.Visible = True
                         Exit Sub
                     End If
 
@@ -626,7 +622,6 @@ Public Class MakeTestWizWindow
                         sender.IsEnabled = True
                         Me.Cursor = Nothing
                         MessageBox.Show("ドキュメントファイルが存在しません。", "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
-                        If LanrimexUserSettings.Instance.initDocApp.ToLower = "Word".ToLower Then oWordDoc.Visible = True
                         Exit Sub
                     End If
                     If Dir(sDocFilePath) = "" Then
@@ -634,7 +629,6 @@ Public Class MakeTestWizWindow
                         sender.IsEnabled = True
                         Me.Cursor = Nothing
                         MessageBox.Show("ドキュメントファイルが存在しません。", "エラー", MessageBoxButton.OK, MessageBoxImage.Exclamation)
-                        If LanrimexUserSettings.Instance.initDocApp.ToLower = "Word".ToLower Then oWordDoc.Visible = True
                         Exit Sub
                     End If
 
@@ -731,6 +725,10 @@ Public Class MakeTestWizWindow
             sender.Cursor = Nothing
             sender.IsEnabled = True
             Me.Cursor = Nothing
+
+            ' Word still held here means the build stopped at a missing question file; the Word
+            ' started hidden is shown with the rows already pasted.
+            If oWordDoc IsNot Nothing AndAlso LanrimexUserSettings.Instance.initDocApp.ToLower = "Word".ToLower Then oWordDoc.Visible = True
 
             If bShowDialogOfDocOpened Then ShowDialogDocOpened()
 
