@@ -90,7 +90,7 @@ namespace LanrimexCopyTool
             App.bVOICE = (bool)chkVOICE.IsChecked;
 
             // At least one of these formats must be chosen before the dialog may close with OK.
-            if (!App.bWord && !App.bIchitaro && !App.bPDF && !App.bTXT && !App.bTXT0 && !App.bTIF)
+            if (!App.bWord && !App.bIchitaro && !App.bPDF && !App.bTXT && !App.bTXT0 && !App.bTIF && !App.bVOICE)
             {
                 MessageBox.Show("コピー元のフォルダが選択されていません。", "Xamコピーツール", MessageBoxButton.OK, MessageBoxImage.Exclamation);
                 return;
