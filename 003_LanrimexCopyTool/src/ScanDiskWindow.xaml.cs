@@ -45,6 +45,9 @@ namespace LanrimexCopyTool
         {
             if (dispatcherTimer != null)
             {
+                // Before the first tick no scan has begun, so Cancel closes the window as it does
+                // before OK.
+                if (dispatcherTimer.IsEnabled) btnOK.Visibility = System.Windows.Visibility.Visible;
                 dispatcherTimer.Stop();
             }
             bBusy = false;
@@ -60,6 +63,13 @@ namespace LanrimexCopyTool
 
         private void Window_Closed(object sender, EventArgs e)
         {
+            // A scan pending or still polling ends with the window; otherwise its loop would go on
+            // after the close and keep the caller waiting.
+            if (dispatcherTimer != null)
+            {
+                dispatcherTimer.Stop();
+            }
+            bBusy = false;
         }
 
         private void dispatcherTimer_Tick(object sender, EventArgs e)
